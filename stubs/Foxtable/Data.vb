@@ -1,0 +1,585 @@
+' Stand-in for the host platform (not the real host): its data layer. DataTable, DataRow, Table, Row
+' and Col sit on System.Data; the data sources are SQLite files reached through Mono.Data.Sqlite.
+Imports System.Text.RegularExpressions
+Imports Mono.Data.Sqlite
+
+Namespace Foxtable
+
+    Public Class DataCol
+        Public Name As String
+        Public Caption As String
+        Public DataType As Type
+    End Class
+
+    Public Class Col
+        Inherits DataCol
+        Public Index As Integer
+        Public Visible As Boolean = True
+        Public ComboList As String
+    End Class
+
+    Public Class DataColCollection
+        Inherits List(Of DataCol)
+
+        Public Overloads Function Contains(ByVal name As String) As Boolean
+            Return Find(Function(c) c.Name = name) IsNot Nothing
+        End Function
+
+        Default Public Overloads ReadOnly Property Item(ByVal name As String) As DataCol
+            Get
+                Return Find(Function(c) c.Name = name)
+            End Get
+        End Property
+    End Class
+
+    Public Class ColCollection
+        Inherits List(Of Col)
+
+        Default Public Overloads ReadOnly Property Item(ByVal name As String) As Col
+            Get
+                Dim c = Find(Function(x) x.Name = name)
+                If c Is Nothing Then Throw New ArgumentException("没有列 " & name)
+                Return c
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>A row of a DataTable: null reads as "" in a text column and as Nothing elsewhere.</summary>
+    Public Class DataRow
+        Public ReadOnly BaseRow As System.Data.DataRow
+        Public ReadOnly DataTable As DataTable
+
+        Friend Sub New(ByVal table As DataTable, ByVal row As System.Data.DataRow)
+            DataTable = table
+            BaseRow = row
+        End Sub
+
+        Default Public Property Item(ByVal name As String) As Object
+            Get
+                Return Read(BaseRow.Table.Columns(name))
+            End Get
+            Set(ByVal value As Object)
+                Write(BaseRow.Table.Columns(name), value)
+            End Set
+        End Property
+
+        Default Public Property Item(ByVal index As Integer) As Object
+            Get
+                Return Read(DataTable.VisibleColumn(index))
+            End Get
+            Set(ByVal value As Object)
+                Write(DataTable.VisibleColumn(index), value)
+            End Set
+        End Property
+
+        Private Function Read(ByVal c As System.Data.DataColumn) As Object
+            If c Is Nothing Then Throw New ArgumentException("没有列")
+            Dim v = If(BaseRow.RowState = System.Data.DataRowState.Deleted, BaseRow(c, System.Data.DataRowVersion.Original), BaseRow(c))
+            If IsDBNull(v) Then Return If(c.DataType Is GetType(String), "", Nothing)
+            Return v
+        End Function
+
+        Private Sub Write(ByVal c As System.Data.DataColumn, ByVal value As Object)
+            If c Is Nothing Then Throw New ArgumentException("没有列")
+            If value Is Nothing OrElse (TypeOf value Is String AndAlso value = "" AndAlso c.DataType IsNot GetType(String)) Then value = DBNull.Value
+            Dim old = Read(c)
+            BaseRow(c) = value
+            Dim dc = DataTable.DataCols(c.ColumnName)
+            Host.FireTableEvent(DataTable.Name, "DataColChanged", Nothing, Sub(e)
+                                                                          e.DataTable = DataTable
+                                                                          e.DataRow = Me
+                                                                          e.DataCol = dc
+                                                                          e.OldValue = old
+                                                                          e.NewValue = Read(c)
+                                                                      End Sub)
+        End Sub
+
+        Public Function IsNull(ByVal name As String) As Boolean
+            Return IsDBNull(BaseRow(name))
+        End Function
+
+        Public ReadOnly Property RowState As System.Data.DataRowState
+            Get
+                Return BaseRow.RowState
+            End Get
+        End Property
+
+        Public Sub Save()
+            DataTable.SaveRows({BaseRow})
+        End Sub
+
+        Public Sub Reject()
+            BaseRow.RejectChanges()
+        End Sub
+
+        Public Sub Delete()
+            BaseRow.Delete()
+        End Sub
+    End Class
+
+    ''' <summary>A row as a Table shows it.</summary>
+    Public Class Row
+        Inherits DataRow
+
+        Friend Sub New(ByVal table As DataTable, ByVal row As System.Data.DataRow)
+            MyBase.New(table, row)
+        End Sub
+
+        Public ReadOnly Property DataRow As DataRow
+            Get
+                Return New DataRow(DataTable, BaseRow)
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>The rows of one table or query, loaded from a data source and saved back to it.</summary>
+    Public Class DataTable
+        Public Name As String
+        Public ConnectionName As String
+        Public LoadFilter As String = ""
+        Public ReadOnly BaseTable As System.Data.DataTable
+
+        Public Sub New(ByVal name As String, ByVal connectionName As String, ByVal table As System.Data.DataTable)
+            Me.Name = name
+            Me.ConnectionName = connectionName
+            BaseTable = table
+        End Sub
+
+        Friend Function VisibleColumn(ByVal index As Integer) As System.Data.DataColumn
+            Return BaseTable.Columns.Cast(Of System.Data.DataColumn).Where(Function(c) Not c.ColumnName.StartsWith("_"))(index)
+        End Function
+
+        Public ReadOnly Property DataCols As DataColCollection
+            Get
+                Dim l As New DataColCollection
+                For Each c As System.Data.DataColumn In BaseTable.Columns
+                    l.Add(New DataCol With {.Name = c.ColumnName, .Caption = c.Caption, .DataType = c.DataType})
+                Next
+                Return l
+            End Get
+        End Property
+
+        Public ReadOnly Property DataRows As List(Of DataRow)
+            Get
+                Return BaseTable.Rows.Cast(Of System.Data.DataRow).Where(Function(r) r.RowState <> System.Data.DataRowState.Deleted).Select(Function(r) New DataRow(Me, r)).ToList()
+            End Get
+        End Property
+
+        ''' <summary>Reads the rows again from the data source, with LoadFilter as the WHERE clause.</summary>
+        Public Sub Load()
+            Dim sql = "SELECT * FROM [" & Name & "]" & If(LoadFilter > "", " WHERE " & LoadFilter, "")
+            Dim fresh = Connections(ConnectionName).Query(sql)
+            BaseTable.Clear()
+            BaseTable.Merge(fresh)
+            BaseTable.AcceptChanges()
+        End Sub
+
+        ''' <summary>Writes the added, changed and deleted rows back to the data source.</summary>
+        Public Sub Save()
+            SaveRows(BaseTable.Rows.Cast(Of System.Data.DataRow).ToArray())
+        End Sub
+
+        Friend Sub SaveRows(ByVal rows As IEnumerable(Of System.Data.DataRow))
+            Dim cols = BaseTable.Columns.Cast(Of System.Data.DataColumn).Where(Function(c) c.ColumnName <> "_Identify").ToList()
+            For Each r In rows.ToList()
+                Select Case r.RowState
+                    Case System.Data.DataRowState.Added
+                        Dim names = String.Join(",", cols.Select(Function(c) "[" & c.ColumnName & "]"))
+                        Dim marks = String.Join(",", cols.Select(Function(c, i) "@p" & i))
+                        Dim id = Connections(ConnectionName).Execute("INSERT INTO [" & Name & "] (" & names & ") VALUES (" & marks & "); SELECT last_insert_rowid()", cols.Select(Function(c) r(c)).ToArray(), True)
+                        If BaseTable.Columns.Contains("_Identify") Then r("_Identify") = CInt(id)
+                    Case System.Data.DataRowState.Modified
+                        Dim sets = String.Join(",", cols.Select(Function(c, i) "[" & c.ColumnName & "]=@p" & i))
+                        Dim values = cols.Select(Function(c) r(c)).ToList()
+                        values.Add(r("_Identify"))
+                        Connections(ConnectionName).Execute("UPDATE [" & Name & "] SET " & sets & " WHERE _Identify=@p" & cols.Count, values.ToArray())
+                    Case System.Data.DataRowState.Deleted
+                        Connections(ConnectionName).Execute("DELETE FROM [" & Name & "] WHERE _Identify=@p0", {r("_Identify", System.Data.DataRowVersion.Original)})
+                    Case Else
+                        Continue For
+                End Select
+                r.AcceptChanges()
+            Next
+        End Sub
+
+        Public Function AddNew(Optional ByVal count As Integer = 1) As DataRow
+            Dim r As System.Data.DataRow = Nothing
+            For i = 1 To count
+                r = BaseTable.NewRow()
+                BaseTable.Rows.Add(r)
+            Next
+            Return New DataRow(Me, r)
+        End Function
+
+        Public Function Find(ByVal filter As String, Optional ByVal sort As String = "", Optional ByVal index As Integer = 0) As DataRow
+            Dim found = BaseTable.Select(filter, sort)
+            Return If(index < found.Length, New DataRow(Me, found(index)), Nothing)
+        End Function
+
+        Public Function Compute(ByVal expression As String, Optional ByVal filter As String = "") As Object
+            Return BaseTable.Compute(expression, filter)
+        End Function
+
+        Public Function GetComboListString(ByVal col As String) As String
+            Return String.Join("|", DataRows.Select(Function(r) CStr(r(col))).Where(Function(s) s > "").Distinct())
+        End Function
+    End Class
+
+    Public Class DataTableCollection
+        Inherits Dictionary(Of String, DataTable)
+
+        Default Public Overloads Property Item(ByVal name As String) As DataTable
+            Get
+                Dim t As DataTable = Nothing
+                If Not TryGetValue(name, t) Then Throw New ArgumentException("没有表 " & name)
+                Return t
+            End Get
+            Set(ByVal value As DataTable)
+                MyBase.Item(name) = value
+            End Set
+        End Property
+    End Class
+
+    ''' <summary>
+    ''' What a grid shows of a DataTable: Filter and Sort on a DataView, the current row, and for a
+    ''' relation table "Parent.Child" only the child rows of the parent's current row.
+    ''' </summary>
+    Public Class Table
+        Public ReadOnly Name As String
+        Public ParentTable As Table
+        Public ParentColumn, ChildColumn As String
+        Private _dataTable As DataTable
+        Private _view As System.Data.DataView
+        Private _filter As String = ""
+        Private _position As Integer
+        Private _cols As ColCollection
+
+        Public Sub New(ByVal name As String, ByVal source As DataTable)
+            Me.Name = name
+            DataSource = source
+        End Sub
+
+        Public Property DataSource As DataTable
+            Get
+                Return _dataTable
+            End Get
+            Set(ByVal value As DataTable)
+                _dataTable = value
+                _view = New System.Data.DataView(value.BaseTable)
+                _cols = Nothing
+                _position = 0
+            End Set
+        End Property
+
+        Public ReadOnly Property DataTable As DataTable
+            Get
+                Return _dataTable
+            End Get
+        End Property
+
+        Private ReadOnly Property View As System.Data.DataView
+            Get
+                Dim f = _filter
+                If ParentTable IsNot Nothing Then
+                    Dim p = ParentTable.Current
+                    Dim link = If(p Is Nothing, "False", "[" & ChildColumn & "] = '" & CStr(p(ParentColumn)).Replace("'", "''") & "'")
+                    f = If(f > "", link & " And (" & f & ")", link)
+                End If
+                If _view.RowFilter <> f Then _view.RowFilter = f
+                Return _view
+            End Get
+        End Property
+
+        Public Property Filter As String
+            Get
+                Return _filter
+            End Get
+            Set(ByVal value As String)
+                _filter = If(value, "")
+            End Set
+        End Property
+
+        Public Property Sort As String
+            Get
+                Return _view.Sort
+            End Get
+            Set(ByVal value As String)
+                _view.Sort = value
+            End Set
+        End Property
+
+        Public ReadOnly Property Rows As List(Of Row)
+            Get
+                Return View.Cast(Of System.Data.DataRowView).Select(Function(v) New Row(_dataTable, v.Row)).ToList()
+            End Get
+        End Property
+
+        Public Property Position As Integer
+            Get
+                Return _position
+            End Get
+            Set(ByVal value As Integer)
+                _position = value
+                Host.FireTableEvent(Name, "CurrentChanged", Me, Nothing)
+            End Set
+        End Property
+
+        Public ReadOnly Property Current As Row
+            Get
+                Dim v = View
+                Return If(_position >= 0 AndAlso _position < v.Count, New Row(_dataTable, v(_position).Row), Nothing)
+            End Get
+        End Property
+
+        Public ReadOnly Property Cols As ColCollection
+            Get
+                If _cols Is Nothing Then
+                    _cols = New ColCollection
+                    For Each c As System.Data.DataColumn In _dataTable.BaseTable.Columns
+                        If Not c.ColumnName.StartsWith("_") Then _cols.Add(New Col With {.Name = c.ColumnName, .Caption = c.Caption, .DataType = c.DataType, .Index = _cols.Count})
+                    Next
+                End If
+                Return _cols
+            End Get
+        End Property
+
+        ''' <summary>A new row, filled with the parent's link value in a relation table, becomes current.</summary>
+        Public Function AddNew() As Row
+            Dim r = _dataTable.BaseTable.NewRow()
+            If ParentTable IsNot Nothing AndAlso ParentTable.Current IsNot Nothing Then r(ChildColumn) = ParentTable.Current(ParentColumn)
+            _dataTable.BaseTable.Rows.Add(r)
+            Dim rows = Me.Rows
+            Position = rows.FindIndex(Function(x) x.BaseRow Is r)
+            Return Current
+        End Function
+
+        Public Sub Save()
+            _dataTable.SaveRows(_dataTable.BaseTable.Rows.Cast(Of System.Data.DataRow).Where(Function(r) r.RowState = System.Data.DataRowState.Deleted OrElse Rows.Exists(Function(x) x.BaseRow Is r)).ToArray())
+        End Sub
+
+        Public Function FindRow(ByVal dr As DataRow) As Integer
+            Return Rows.FindIndex(Function(x) x.BaseRow Is dr.BaseRow)
+        End Function
+
+        Public Function Compute(ByVal expression As String, Optional ByVal filter As String = "") As Object
+            Dim f = View.RowFilter
+            If filter > "" Then f = If(f > "", "(" & f & ") And (" & filter & ")", filter)
+            Return _dataTable.BaseTable.Compute(expression, f)
+        End Function
+
+        ''' <summary>Ends an edit in the grid: here every edit is already in the row.</summary>
+        Public Sub FinishEditing()
+        End Sub
+
+        Public Function GetColVisibleWidth() As String
+            Throw New NotImplementedException("issue 3")
+        End Function
+    End Class
+
+    Public Class TableCollection
+        Inherits Dictionary(Of String, Table)
+
+        Default Public Overloads Property Item(ByVal name As String) As Table
+            Get
+                Dim t As Table = Nothing
+                If Not TryGetValue(name, t) Then Throw New ArgumentException("没有表 " & name)
+                Return t
+            End Get
+            Set(ByVal value As Table)
+                MyBase.Item(name) = value
+            End Set
+        End Property
+    End Class
+
+    ''' <summary>SQL run on a named connection; {name} is a table name, #date# a date.</summary>
+    Public Class SQLCommand
+        Public ConnectionName As String
+        Public CommandText As String
+
+        Public Function ExecuteNonQuery() As Integer
+            Return Connections(ConnectionName).Execute(CommandText, {})
+        End Function
+
+        Public Function ExecuteScalar() As Object
+            Dim v = Connections(ConnectionName).Execute(CommandText, {}, True)
+            Return If(IsDBNull(v), Nothing, v)
+        End Function
+
+        ''' <summary>The result as a DataTable; with fromDB it keeps the name of the queried table, so Save writes back.</summary>
+        Public Function ExecuteReader(Optional ByVal fromDB As Boolean = False) As DataTable
+            Dim m = Regex.Match(CommandText, "\{([^{}]+)\}")
+            Return New DataTable(If(fromDB AndAlso m.Success, m.Groups(1).Value, ""), ConnectionName, Connections(ConnectionName).Query(CommandText))
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' A data source. A Jet string's Data Source=…x.mdb is an SQLite file made from x.sql beside it
+    ''' when missing; a SQLOLEDB string's Initial Catalog=db is &lt;folder&gt;/db.db under the folder
+    ''' that the host setting FOXTABLE_SERVERS names, made from stubs/server/db.sql.
+    ''' </summary>
+    Public Class Connection
+        Public ReadOnly Name, ConnectionString, Path As String
+
+        Public Sub New(ByVal name As String, ByVal connectionString As String)
+            Me.Name = name
+            Me.ConnectionString = connectionString
+            Path = FilePath(connectionString)
+        End Sub
+
+        Friend Shared Function FilePath(ByVal connectionString As String) As String
+            Dim part = Function(key As String) Regex.Match(connectionString, "(?:^|;)\s*" & key & "\s*=\s*([^;]*)", RegexOptions.IgnoreCase).Groups(1).Value.Trim()
+            If part("Provider").StartsWith("SQLOLEDB", StringComparison.OrdinalIgnoreCase) Then
+                Dim folder = Environment.GetEnvironmentVariable("FOXTABLE_SERVERS")
+                If String.IsNullOrEmpty(folder) Then Return Nothing
+                Return System.IO.Path.Combine(folder, part("Initial Catalog") & ".db")
+            End If
+            Return part("Data Source")
+        End Function
+
+        Friend Function Open() As SqliteConnection
+            If Path Is Nothing Then Throw New InvalidOperationException("无法连接数据源 " & Name)
+            If Not File.Exists(Path) Then
+                Dim script = System.IO.Path.ChangeExtension(Path, ".sql")
+                If Not File.Exists(script) Then script = System.IO.Path.Combine(Host.StubsPath, "server", System.IO.Path.GetFileNameWithoutExtension(Path) & ".sql")
+                Using c As New SqliteConnection("Data Source=" & Path)
+                    c.Open()
+                    Using cmd As New SqliteCommand(File.ReadAllText(script), c)
+                        cmd.ExecuteNonQuery()
+                    End Using
+                End Using
+            End If
+            Dim conn As New SqliteConnection("Data Source=" & Path)
+            conn.Open()
+            Return conn
+        End Function
+
+        ''' <summary>The three translations: {name}, #date#, and the functions Year, Month and getdate.</summary>
+        Friend Shared Function Translate(ByVal sql As String) As String
+            sql = Regex.Replace(sql, "\{([^{}]+)\}", "[$1]")
+            Return Regex.Replace(sql, "#([^#']+)#", Function(m) "'" & Date.Parse(m.Groups(1).Value).ToString("yyyy-MM-dd HH:mm:ss") & "'")
+        End Function
+
+        Private Function Command(ByVal conn As SqliteConnection, ByVal sql As String, ByVal values As Object()) As SqliteCommand
+            Dim cmd As New SqliteCommand(Translate(sql), conn)
+            For i = 0 To values.Length - 1
+                Dim v = values(i)
+                If TypeOf v Is Date Then v = CDate(v).ToString("yyyy-MM-dd HH:mm:ss")
+                If TypeOf v Is Boolean Then v = If(CBool(v), 1, 0)
+                cmd.Parameters.AddWithValue("@p" & i, v)
+            Next
+            Return cmd
+        End Function
+
+        Friend Function Execute(ByVal sql As String, ByVal values As Object(), Optional ByVal scalar As Boolean = False) As Object
+            Using conn = Open(), cmd = Command(conn, sql, values)
+                Return If(scalar, cmd.ExecuteScalar(), cmd.ExecuteNonQuery())
+            End Using
+        End Function
+
+        ''' <summary>Rows of a query, typed by the declared column types (dates from ISO text, Yes/No from 0/1).</summary>
+        Friend Function Query(ByVal sql As String) As System.Data.DataTable
+            Dim t As New System.Data.DataTable
+            Dim raw As New List(Of Object())
+            Using conn = Open(), cmd = Command(conn, sql, {}), rd = cmd.ExecuteReader()
+                For i = 0 To rd.FieldCount - 1
+                    t.Columns.Add(rd.GetName(i), TypeOfDeclared(rd.GetDataTypeName(i)))
+                Next
+                While rd.Read()
+                    Dim values(rd.FieldCount - 1) As Object
+                    For i = 0 To rd.FieldCount - 1
+                        values(i) = If(rd.IsDBNull(i), DBNull.Value, rd.GetValue(i))
+                    Next
+                    raw.Add(values)
+                End While
+            End Using
+            For i = 0 To t.Columns.Count - 1
+                If t.Columns(i).DataType Is GetType(Object) Then
+                    Dim k = i
+                    Dim first = raw.Select(Function(v) v(k)).FirstOrDefault(Function(v) Not IsDBNull(v))
+                    t.Columns(i).DataType = If(first Is Nothing, GetType(String), If(TypeOf first Is Long, GetType(Integer), first.GetType()))
+                End If
+            Next
+            For Each values In raw
+                t.Rows.Add(values.Select(Function(v, i) ToColumn(v, t.Columns(i).DataType)).ToArray())
+            Next
+            t.AcceptChanges()
+            Return t
+        End Function
+
+        Private Shared Function TypeOfDeclared(ByVal declared As String) As Type
+            declared = If(declared, "").ToUpperInvariant()
+            If declared = "" Then Return GetType(Object)
+            If declared.Contains("BIT") OrElse declared.Contains("BOOL") OrElse declared.Contains("YESNO") Then Return GetType(Boolean)
+            If declared.Contains("INT") Then Return GetType(Integer)
+            If declared.Contains("DATE") OrElse declared.Contains("TIME") Then Return GetType(Date)
+            If declared.Contains("REAL") OrElse declared.Contains("DOUB") OrElse declared.Contains("FLOA") OrElse declared.Contains("MONEY") OrElse declared.Contains("NUM") OrElse declared.Contains("DEC") Then Return GetType(Double)
+            Return GetType(String)
+        End Function
+
+        Private Shared Function ToColumn(ByVal v As Object, ByVal type As Type) As Object
+            If IsDBNull(v) OrElse v.GetType() Is type Then Return v
+            If type Is GetType(Date) Then Return If(TypeOf v Is Date, v, Date.Parse(CStr(v), Globalization.CultureInfo.InvariantCulture))
+            If type Is GetType(Boolean) Then Return Convert.ToInt64(v) <> 0
+            Return Convert.ChangeType(v, type, Globalization.CultureInfo.InvariantCulture)
+        End Function
+
+        Public Function GetTableNames() As List(Of String)
+            Return Query("SELECT name FROM sqlite_master WHERE type IN ('table','view') AND name NOT LIKE 'sqlite%'").Rows.Cast(Of System.Data.DataRow).Select(Function(r) CStr(r(0))).ToList()
+        End Function
+    End Class
+
+    Public Class ConnectionCollection
+        Inherits Dictionary(Of String, Connection)
+
+        Default Public Overloads ReadOnly Property Item(ByVal name As String) As Connection
+            Get
+                Dim c As Connection = Nothing
+                If Not TryGetValue(name, c) Then Throw New ArgumentException("没有数据源 " & name)
+                Return c
+            End Get
+        End Property
+
+        Public Overloads Sub Add(ByVal name As String, ByVal connectionString As String)
+            MyBase.Add(name, New Connection(name, connectionString))
+        End Sub
+
+        Public Function Contains(ByVal name As String) As Boolean
+            Return ContainsKey(name)
+        End Function
+
+        ''' <summary>False when the string names no file on this machine that can be opened.</summary>
+        Public Function TryConnect(ByVal connectionString As String, Optional ByVal password As String = "") As Boolean
+            Try
+                Call New Connection("", connectionString).Open().Dispose()
+                Return True
+            Catch
+                Return False
+            End Try
+        End Function
+    End Class
+
+    <SqliteFunction(Name:="Year", Arguments:=1, FuncType:=FunctionType.Scalar)>
+    Public Class SqlYear
+        Inherits SqliteFunction
+        Public Overrides Function Invoke(ByVal args() As Object) As Object
+            Return If(IsDBNull(args(0)) OrElse args(0) Is Nothing, DBNull.Value, CObj(Date.Parse(CStr(args(0)), Globalization.CultureInfo.InvariantCulture).Year))
+        End Function
+    End Class
+
+    <SqliteFunction(Name:="Month", Arguments:=1, FuncType:=FunctionType.Scalar)>
+    Public Class SqlMonth
+        Inherits SqliteFunction
+        Public Overrides Function Invoke(ByVal args() As Object) As Object
+            Return If(IsDBNull(args(0)) OrElse args(0) Is Nothing, DBNull.Value, CObj(Date.Parse(CStr(args(0)), Globalization.CultureInfo.InvariantCulture).Month))
+        End Function
+    End Class
+
+    <SqliteFunction(Name:="getdate", Arguments:=0, FuncType:=FunctionType.Scalar)>
+    Public Class SqlGetDate
+        Inherits SqliteFunction
+        Public Overrides Function Invoke(ByVal args() As Object) As Object
+            Return Date.Now.ToString("yyyy-MM-dd HH:mm:ss")
+        End Function
+    End Class
+
+End Namespace
