@@ -5,6 +5,27 @@ Imports Mono.Data.Sqlite
 
 Namespace Foxtable
 
+    ''' <summary>Items by name; a missing name throws, naming what is missing.</summary>
+    Public Class NamedCollection(Of T)
+        Inherits Dictionary(Of String, T)
+        Private ReadOnly _kind As String
+
+        Public Sub New(ByVal kind As String)
+            _kind = kind
+        End Sub
+
+        Default Public Overloads Property Item(ByVal name As String) As T
+            Get
+                Dim v As T = Nothing
+                If Not TryGetValue(name, v) Then Throw New ArgumentException("没有" & _kind & " " & name)
+                Return v
+            End Get
+            Set(ByVal value As T)
+                MyBase.Item(name) = value
+            End Set
+        End Property
+    End Class
+
     Public Class DataCol
         Public Name As String
         Public Caption As String
@@ -226,18 +247,11 @@ Namespace Foxtable
     End Class
 
     Public Class DataTableCollection
-        Inherits Dictionary(Of String, DataTable)
+        Inherits NamedCollection(Of DataTable)
 
-        Default Public Overloads Property Item(ByVal name As String) As DataTable
-            Get
-                Dim t As DataTable = Nothing
-                If Not TryGetValue(name, t) Then Throw New ArgumentException("没有表 " & name)
-                Return t
-            End Get
-            Set(ByVal value As DataTable)
-                MyBase.Item(name) = value
-            End Set
-        End Property
+        Public Sub New()
+            MyBase.New("表")
+        End Sub
     End Class
 
     ''' <summary>
@@ -377,18 +391,11 @@ Namespace Foxtable
     End Class
 
     Public Class TableCollection
-        Inherits Dictionary(Of String, Table)
+        Inherits NamedCollection(Of Table)
 
-        Default Public Overloads Property Item(ByVal name As String) As Table
-            Get
-                Dim t As Table = Nothing
-                If Not TryGetValue(name, t) Then Throw New ArgumentException("没有表 " & name)
-                Return t
-            End Get
-            Set(ByVal value As Table)
-                MyBase.Item(name) = value
-            End Set
-        End Property
+        Public Sub New()
+            MyBase.New("表")
+        End Sub
     End Class
 
     ''' <summary>SQL run on a named connection; {name} is a table name, #date# a date.</summary>
@@ -529,15 +536,11 @@ Namespace Foxtable
     End Class
 
     Public Class ConnectionCollection
-        Inherits Dictionary(Of String, Connection)
+        Inherits NamedCollection(Of Connection)
 
-        Default Public Overloads ReadOnly Property Item(ByVal name As String) As Connection
-            Get
-                Dim c As Connection = Nothing
-                If Not TryGetValue(name, c) Then Throw New ArgumentException("没有数据源 " & name)
-                Return c
-            End Get
-        End Property
+        Public Sub New()
+            MyBase.New("数据源")
+        End Sub
 
         Public Overloads Sub Add(ByVal name As String, ByVal connectionString As String)
             MyBase.Add(name, New Connection(name, connectionString))

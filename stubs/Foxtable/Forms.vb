@@ -45,27 +45,19 @@ Namespace Foxtable
     End Class
 
     Public Class FormCollection
-        Inherits Dictionary(Of String, Form)
+        Inherits NamedCollection(Of Form)
 
-        Default Public Overloads ReadOnly Property Item(ByVal name As String) As Form
-            Get
-                Dim f As Form = Nothing
-                If Not TryGetValue(name, f) Then Throw New ArgumentException("没有窗口 " & name)
-                Return f
-            End Get
-        End Property
+        Public Sub New()
+            MyBase.New("窗口")
+        End Sub
     End Class
 
     Public Class ControlCollection
-        Inherits Dictionary(Of String, WinForm.Control)
+        Inherits NamedCollection(Of WinForm.Control)
 
-        Default Public Overloads ReadOnly Property Item(ByVal name As String) As WinForm.Control
-            Get
-                Dim c As WinForm.Control = Nothing
-                If Not TryGetValue(name, c) Then Throw New ArgumentException("没有控件 " & name)
-                Return c
-            End Get
-        End Property
+        Public Sub New()
+            MyBase.New("控件")
+        End Sub
     End Class
 
 End Namespace

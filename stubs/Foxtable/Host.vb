@@ -228,7 +228,8 @@ Namespace Foxtable
         End Function
 
         Private Shared Sub ShowRow(ByVal r As Row)
-            Print(If(r Is Nothing, "(没有当前行)", RowText(r.BaseRow)))
+            Dim text = If(r Is Nothing, "(没有当前行)", RowText(r.BaseRow))
+            Print(If(text = "", "(空行)", text))
         End Sub
 
         ''' <summary>Prints the rows a table shows; DrawCell runs for each cell and its Style is printed.</summary>

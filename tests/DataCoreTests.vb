@@ -1,0 +1,181 @@
+''' <summary>J1–J11: the project, its data and its table events, run through the host as a user types them.</summary>
+Public Class DataCoreTests
+    Inherits HostTest
+
+    Private Sub Seed(ByVal ParamArray sql() As String)
+        For Each s In sql
+            Scalar(s)
+        Next
+        For Each t In DataTables.Values
+            t.Load()
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub J1_OpenGivesTheSourcesTheirFilesAndLeavesThreeTablesUnloaded()
+        Assert.Contains("数据源 lawfare: " & Path.Combine(Folder, "lawfare.mdb"), Opening)
+        Assert.Contains("数据源 sqldb: " & Path.Combine(Folder, "lawfare.mdb"), Opening)
+        Assert.Contains("数据源 update: " & Path.Combine(Folder, "update.mdb"), Opening)
+        For Each t In {"公司机构", "公司层级", "对方当事人"}
+            Assert.Contains("表 " & t & ": 未加载", Opening)
+        Next
+        Assert.Contains("表 律所: 1 行", Opening)
+        Scalar("insert into 公司机构(公司名称) values ('甲公司')")
+        Assert.Equal(0, DataTables("公司机构").DataRows.Count)
+        DataTables("公司机构").Load()
+        Assert.Equal("甲公司", DataTables("公司机构").DataRows(0)("公司名称"))
+    End Sub
+
+    <Fact>
+    Public Sub J2_CloseDeletesEveryReminder()
+        Seed("insert into 提醒(内容) values ('a'),('b')")
+        Assert.Contains("项目已关闭", Run("exit"))
+        Assert.Equal(0L, Scalar("select count(*) from 提醒"))
+    End Sub
+
+    <Fact>
+    Public Sub J3_SqlHelpersRunReadScalarAndReadTable()
+        Dim out = Run("call ExecuteSQL sqldb ""insert into {提醒}(内容) values ('x')""",
+                      "call GetScalar sqldb ""select count(*) from {提醒}""",
+                      "call GetOuterDataTable sqldb ""select 内容 from {提醒}""")
+        Assert.Equal({"1", "1", "0: 内容=x"}, out.Split({Environment.NewLine}, StringSplitOptions.None).Where(Function(l) Not l.StartsWith(">") AndAlso l > ""))
+        Assert.Equal("提醒", CType(Functions.Execute("GetOuterDataTable", "sqldb", "select * from {提醒}", True), Foxtable.DataTable).Name)
+    End Sub
+
+    <Fact>
+    Public Sub J4_NextCodeFollowsTheMonthsHighestCode()
+        Dim month = Format(Date.Today, "yyyyMM")
+        Dim last = Format(Date.Today.AddMonths(-1), "yyyy-MM-dd")
+        Seed("insert into 案件信息(系统编号,创建时间) values ('AJ" & month & "0007', datetime('now','localtime')), ('AJ" & Format(Date.Today.AddMonths(-1), "yyyyMM") & "0099', '" & last & " 10:00:00')",
+             "insert into 合同信息(系统编码,创建时间) values ('HT" & month & "0012', datetime('now','localtime'))")
+        Dim out = Run("call NextCode AJ", "call NextCode GW", "call NextCode HT", "call NextCode XX")
+        Assert.Contains("AJ" & month & "0008", out)
+        Assert.Contains("GW" & month & "0001", out)
+        Assert.Contains("HT" & month & "0013", out)
+        Assert.Contains("call NextCode XX" & Environment.NewLine & "(空)", out)
+    End Sub
+
+    <Fact>
+    Public Sub J5_CaseGridRefusesEditsAndFiltersItsLinkedTables()
+        Seed("insert into 案件信息(系统编号,案件名称) values ('A''1','甲'),('B2','乙')",
+             "insert into 收支记录(案件编号) values ('A''1'),('B2'),('B2')",
+             "insert into 发票记录(案件编号) values ('A''1')")
+        Assert.Contains("不能编辑 案件名称", Run("select 案件信息 0", "cell 案件信息 案件名称 丙"))
+        Run("open 案件信息", "select 案件信息 0")
+        Assert.Equal("案件编号 = 'A''1'", Tables("案件信息_Table2").Filter)
+        Assert.Equal(1, Tables("案件信息_Table2").Rows.Count)
+        Assert.Equal(1, Tables("案件信息_Table5").Rows.Count)
+        Run("select 案件信息 1")
+        Assert.Equal(2, Tables("案件信息_Table2").Rows.Count)
+        Run("select 案件信息 -1")
+        Assert.Equal("False", Tables("案件信息_Table5").Filter)
+        Assert.Equal(0, Tables("案件信息_Table2").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub J6_TickingOneProgressFlagClearsTheOther()
+        Seed("insert into 案件进展(案件进展,待办,完成) values ('立案',0,1)")
+        Run("select 案件进展 0", "cell 案件进展 待办 True")
+        Assert.Equal(False, Scalar("select 完成 from 案件进展"))
+        Assert.Equal(True, Scalar("select 待办 from 案件进展"))
+        Run("cell 案件进展 完成 True")
+        Assert.Equal(False, Scalar("select 待办 from 案件进展"))
+        Run("cell 案件进展 完成 False")
+        Assert.Equal(False, Tables("案件进展").Current("完成"))
+        Assert.Equal(True, Scalar("select 完成 from 案件进展"))
+    End Sub
+
+    <Fact>
+    Public Sub J7_SelectingLinkedCaseLawMovesTheLibrary()
+        Seed("insert into 案件信息(系统编号) values ('C1')",
+             "insert into 案例法规库(案件编号,主题) values ('X','一'),('X','二'),('C1','三')")
+        Run("open 案件信息", "select 案件信息 0", "select 案件信息.案例法规库 0")
+        Assert.Equal(2, Tables("案例法规库").Position)
+        Assert.Equal("三", Tables("案例法规库").Current("主题"))
+    End Sub
+
+    <Fact>
+    Public Sub J8_AttachmentsGoUnderTheCaseNameOrAreRefused()
+        Dim file = Path.Combine(Folder, "a.txt")
+        IO.File.WriteAllText(file, "x")
+        Seed("insert into 案件信息(系统编号,案件名称) values ('C1','合同纠纷'),('C2',NULL)",
+             "insert into 案例法规库(案件编号,主题) values ('C1','三')")
+        Run("select 案件信息 0", "attach 案件信息 附件 " & file, "attach 案件信息.案例法规库 附件 " & file)
+        Assert.True(IO.File.Exists(Path.Combine(Folder, "Attachments", "合同纠纷", "a.txt")))
+        Assert.True(IO.File.Exists(Path.Combine(Folder, "Attachments", "案例法规库", "a.txt")))
+        Dim out = Run("select 案件信息 1", "attach 案件信息 附件 " & file)
+        Assert.Contains("请先输入案件名称,系统会按照案件建立文件夹!", out)
+        Assert.Contains("附件未添加", out)
+    End Sub
+
+    <Fact>
+    Public Sub J9_WorkflowStepsFollowTheCurrentTemplate()
+        Seed("insert into 工作流程模板(模板名称) values ('一'),('二')",
+             "insert into 模板明细(模板ID,流程节点) values (1,'立案'),(1,'开庭'),(2,'执行')")
+        Run("open 流程模板", "select 工作流程模板 1")
+        Assert.Equal("模板ID = 2", Tables("流程模板_Table2").Filter)
+        Assert.Equal("执行", Tables("流程模板_Table2").Rows.Single()("流程节点"))
+        Run("select 工作流程模板 5")
+        Assert.Empty(Tables("流程模板_Table2").Rows)
+    End Sub
+
+    <Fact>
+    Public Sub J10_IncomeGridRefusesEditsAndStylesTheDirection()
+        Seed("insert into 收支记录(收支方向,经办人) values ('收入','甲'),('支出','乙'),(NULL,'丙')")
+        Assert.Contains("不能编辑 经办人", Run("select 收支记录 0", "cell 收支记录 经办人 丁"))
+        Dim out = Run("show 收支记录")
+        Assert.Contains("收支方向=收入 {收入}", out)
+        Assert.Contains("收支方向=支出 {支出}", out)
+        Assert.Contains("经办人=丙" & Environment.NewLine, out)
+    End Sub
+
+    <Fact>
+    Public Sub J11_DoubleClickOnAGroupShowsItsRights()
+        Run("open 分组管理")
+        Dim tree = CType(Forms("分组管理").Controls("TreeView1"), WinForm.TreeView)
+        Assert.Contains("管理员默认拥有所有权限!", Run("select 分组管理_Table1 0", "dblclick 分组管理_Table1"))
+        Run("select 分组管理_Table1 1", "dblclick 分组管理_Table1")
+        Assert.Equal({"案件信息", "合同信息"}, tree.AllNodes.Where(Function(n) n.Checked).Select(Function(n) n.Name))
+        Run("cell 分组管理_Table1 qx """"", "dblclick 分组管理_Table1")
+        Assert.DoesNotContain(tree.AllNodes, Function(n) n.Checked)
+    End Sub
+
+    <Fact>
+    Public Sub RelationTableShowsAndFillsTheParentsChildren()
+        Seed("insert into 案件信息(系统编号) values ('C1'),('C2')", "insert into 案件进展(案件编号,案件进展) values ('C2','开庭')")
+        Run("select 案件信息 0", "addnew 案件信息.案件进展", "save 案件信息.案件进展")
+        Assert.Equal("C1", Scalar("select 案件编号 from 案件进展 where 案件进展 is null"))
+        Assert.Single(Tables("案件信息.案件进展").Rows)
+        Run("select 案件信息 1")
+        Assert.Equal("开庭", Tables("案件信息.案件进展").Current("案件进展"))
+    End Sub
+
+    <Fact>
+    Public Sub SaveWritesChangesAndRejectUndoesThem()
+        Seed("insert into 律师信息(姓名) values ('甲'),('乙')")
+        Dim t = Tables("律师信息")
+        t.Current("姓名") = "丙"
+        t.Current.Reject()
+        Assert.Equal("甲", t.Current("姓名"))
+        t.AddNew()("姓名") = "丁"
+        t.Current.Reject()
+        Assert.Equal(2, t.Rows.Count)
+        t.Position = 1
+        t.Current("电话1") = "123"
+        Run("delete 律师信息", "save 律师信息")
+        Assert.Equal(1L, Scalar("select count(*) from 律师信息"))
+        t.Position = 0
+        t.Current("电话1") = "456"
+        t.Current.Save()
+        Assert.Equal("456", Scalar("select 电话1 from 律师信息"))
+    End Sub
+
+    <Fact>
+    Public Sub LoadFilterTakesDatesAndSqlTakesYearAndMonth()
+        Seed("insert into 收支记录(发生日期,收入金额) values ('2025-12-31 23:00:00',1),('2026-01-01 00:00:00',2),('2026-03-31 00:00:00',4),('2026-04-01 00:00:00',8)")
+        DataTables("收支记录").LoadFilter = "发生日期>=#" & New Date(2026, 1, 1) & "# and 发生日期<=#" & New Date(2026, 3, 31) & "#"
+        DataTables("收支记录").Load()
+        Assert.Equal(6.0, DataTables("收支记录").Compute("Sum(收入金额)"))
+        Assert.Equal(8.0, Scalar("select sum(收入金额) from {收支记录} where Year(发生日期)=2026 and Month(发生日期)=4"))
+    End Sub
+End Class

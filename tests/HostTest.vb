@@ -1,0 +1,37 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>Opens a fresh copy of project/ in the host, as bin/Foxtable.exe does, and types commands.</summary>
+Public MustInherit Class HostTest
+    Implements IDisposable
+    Protected ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "lawfare-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly Output As New StringWriter
+    Protected ReadOnly Opening As String
+
+    Protected Sub New()
+        Directory.CreateDirectory(Folder)
+        For Each f In Directory.GetFiles(Path.Combine(ApplicationPath, "..", "project"))
+            If Not f.EndsWith(".mdb") Then File.Copy(f, Path.Combine(Folder, Path.GetFileName(f)))
+        Next
+        Host.Out = Output
+        Host.Open(Folder)
+        Opening = Output.ToString()
+    End Sub
+
+    ''' <summary>What the host printed for these commands.</summary>
+    Protected Function Run(ByVal ParamArray lines() As String) As String
+        Output.GetStringBuilder().Clear()
+        For Each l In lines
+            Host.Run(l)
+        Next
+        Return Output.ToString()
+    End Function
+
+    Protected Function Scalar(ByVal sql As String) As Object
+        Return New SQLCommand With {.ConnectionName = "sqldb", .CommandText = sql}.ExecuteScalar()
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Host.Close()
+        Directory.Delete(Folder, True)
+    End Sub
+End Class
