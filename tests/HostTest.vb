@@ -26,8 +26,8 @@ Public MustInherit Class HostTest
         Return Output.ToString()
     End Function
 
-    Protected Function Scalar(ByVal sql As String) As Object
-        Return New SQLCommand With {.ConnectionName = "sqldb", .CommandText = sql}.ExecuteScalar()
+    Protected Function Scalar(ByVal sql As String, Optional ByVal connection As String = "sqldb") As Object
+        Return New SQLCommand With {.ConnectionName = connection, .CommandText = sql}.ExecuteScalar()
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

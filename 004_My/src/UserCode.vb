@@ -151,13 +151,13 @@ Public Module UserCode
 
 			'下面都是需要更新的代码
 
-			Dim dbt As New ADOXBuilder("lawyer")
+			Dim dbt As New ADOXBuilder("lawfare")
 
 			dbt.Open()
 
 
 			Dim tablenames As List(Of String)
-			tablenames = OO_00oOO.Connections("lawyer").GetTableNames
+			tablenames = OO_00oOO.Connections("lawfare").GetTableNames
 
 			If tablenames.Contains("工作流程模板") = False Then
 

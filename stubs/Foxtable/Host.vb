@@ -100,7 +100,12 @@ Namespace Foxtable
                 Connections.Add(w(1), e.ConnectionString)
                 Print("数据源 " & w(1) & ": " & Connections(w(1)).Path)
             Next
+            Dim names = Connections.Keys.ToDictionary(Function(c) c, Function(c) Connections(c).GetTableNames())
             For Each w In lines.Where(Function(x) x(0) = "table")
+                If Not names(w(2)).Contains(w(1)) Then
+                    Print("表 " & w(1) & ": 数据源中没有")
+                    Continue For
+                End If
                 Dim t As New DataTable(w(1), w(2), Connections(w(2)).Query("SELECT * FROM [" & w(1) & "] WHERE 0"))
                 DataTables.Add(w(1), t)
                 Tables.Add(w(1), New Table(w(1), t))
@@ -113,8 +118,15 @@ Namespace Foxtable
             Next
             For Each w In lines
                 Select Case w(0)
-                    Case "relation" : Tables.Add(w(1), New Table(w(1), DataTables(w(1).Split("."c)(1))) With {.ParentTable = Tables(w(1).Split("."c)(0)), .ParentColumn = w(2), .ChildColumn = w(3)})
-                    Case "formtable" : Tables.Add(w(1), New Table(w(1), DataTables(w(2))))
+                    Case "relation", "formtable"
+                        Dim source = If(w(0) = "formtable", w(2), w(1).Split("."c)(1))
+                        If Not DataTables.ContainsKey(source) Then Continue For
+                        Tables.Add(w(1), New Table(w(1), DataTables(source)))
+                        If w(0) = "relation" Then
+                            Tables(w(1)).ParentTable = Tables(w(1).Split("."c)(0))
+                            Tables(w(1)).ParentColumn = w(2)
+                            Tables(w(1)).ChildColumn = w(3)
+                        End If
                 End Select
             Next
         End Sub
