@@ -409,4 +409,23 @@ Public Module UserCode
 		Return Sqlcon.ExecuteReader(fromDB)
 
 	End Function
+
+	''' <summary>
+	''' "1" only when the registration kept in the 用户 row, as 软件注册 writes it, holds: type "1" a
+	''' code of this computer's ID with cid this computer, type "2" a code of uid and the user name.
+	''' Else "0".
+	''' </summary>
+	Public Function checkreg(ByVal Args() As Object) As Object
+
+		Dim usertab As Row = Tables("用户").Rows(0)
+		Dim rcode As String = DecryptText(usertab("rcode"), "<encryption-key>", "<encryption-key>")
+		If usertab("rtype") = "1" AndAlso rcode = ComputerId AndAlso usertab("cid") = ComputerId Then
+			Return "1"
+		End If
+		If usertab("rtype") = "2" AndAlso rcode <> "" AndAlso rcode = usertab("uid") & usertab("用户名") Then
+			Return "1"
+		End If
+		Return "0"
+
+	End Function
 End Module

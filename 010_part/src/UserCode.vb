@@ -1588,6 +1588,8 @@ Public Module UserCode
             Exit Sub
         End If
         '*************************
+        Forms("更改用户").Text = "更改用户-" & mynode.Text
+        Forms("更改用户").Controls("TextBox1").Text = mynode.ParentNode.Text
         Forms("更改用户").Open()
     End Sub
 
