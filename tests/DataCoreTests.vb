@@ -115,7 +115,7 @@ Public Class DataCoreTests
         Run("open 流程模板", "select 工作流程模板 1")
         Assert.Equal("模板ID = 2", Tables("流程模板_Table2").Filter)
         Assert.Equal("执行", Tables("流程模板_Table2").Rows.Single()("流程节点"))
-        Run("select 工作流程模板 5")
+        Run("select 工作流程模板 -1")
         Assert.Empty(Tables("流程模板_Table2").Rows)
     End Sub
 

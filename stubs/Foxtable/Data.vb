@@ -36,6 +36,7 @@ Namespace Foxtable
         Inherits DataCol
         Public Index As Integer
         Public Visible As Boolean = True
+        Public Width As Integer = 100
         Public ComboList As String
     End Class
 
@@ -164,6 +165,12 @@ Namespace Foxtable
             Me.Name = name
             Me.ConnectionName = connectionName
             BaseTable = table
+            If table.Columns.Contains("_Identify") Then
+                ' A new row gets a temporary key below zero until Save gives it the data source's key.
+                table.Columns("_Identify").AutoIncrement = True
+                table.Columns("_Identify").AutoIncrementSeed = -1
+                table.Columns("_Identify").AutoIncrementStep = -1
+            End If
         End Sub
 
         Friend Function VisibleColumn(ByVal index As Integer) As System.Data.DataColumn
@@ -208,7 +215,15 @@ Namespace Foxtable
                         Dim names = String.Join(",", cols.Select(Function(c) "[" & c.ColumnName & "]"))
                         Dim marks = String.Join(",", cols.Select(Function(c, i) "@p" & i))
                         Dim id = Connections(ConnectionName).Execute("INSERT INTO [" & Name & "] (" & names & ") VALUES (" & marks & "); SELECT last_insert_rowid()", cols.Select(Function(c) r(c)).ToArray(), True)
-                        If BaseTable.Columns.Contains("_Identify") Then r("_Identify") = CInt(id)
+                        If BaseTable.Columns.Contains("_Identify") Then
+                            Dim temporary = r("_Identify")
+                            r("_Identify") = CInt(id)
+                            For Each child In Tables.Values.Where(Function(t) t.ParentColumn = "_Identify" AndAlso t.ParentTable.DataTable Is Me)
+                                For Each c In child.DataTable.BaseTable.Select("[" & child.ChildColumn & "] = " & CStr(temporary))
+                                    c(child.ChildColumn) = id
+                                Next
+                            Next
+                        End If
                     Case System.Data.DataRowState.Modified
                         Dim sets = String.Join(",", cols.Select(Function(c, i) "[" & c.ColumnName & "]=@p" & i))
                         Dim values = cols.Select(Function(c) r(c)).ToList()
@@ -266,6 +281,8 @@ Namespace Foxtable
         Private _view As System.Data.DataView
         Private _filter As String = ""
         Private _position As Integer
+        ''' <summary>The current column, as an index of Cols.</summary>
+        Public ColPosition As Integer
         Private _cols As ColCollection
 
         Public Sub New(ByVal name As String, ByVal source As DataTable)
@@ -338,9 +355,11 @@ Namespace Foxtable
             End Set
         End Property
 
+        ''' <summary>The row at Position; a position past the last row falls back to the last row, as a grid does.</summary>
         Public ReadOnly Property Current As Row
             Get
                 Dim v = View
+                If _position >= v.Count Then _position = v.Count - 1
                 Return If(_position >= 0 AndAlso _position < v.Count, New Row(_dataTable, v(_position).Row), Nothing)
             End Get
         End Property
@@ -385,9 +404,42 @@ Namespace Foxtable
         Public Sub FinishEditing()
         End Sub
 
+        ''' <summary>The visible columns in order, each "name,width", separated by "|".</summary>
         Public Function GetColVisibleWidth() As String
-            Throw New NotImplementedException("issue 3")
+            Return String.Join("|", Cols.Where(Function(c) c.Visible).Select(Function(c) c.Name & "," & c.Width))
         End Function
+
+        ''' <summary>Moves the current column by one place; Index follows the new order.</summary>
+        Friend Sub MoveColumn(ByVal offset As Integer)
+            Dim j = ColPosition + offset
+            If j < 0 OrElse j >= Cols.Count Then Return
+            Dim c = _cols(ColPosition)
+            _cols.RemoveAt(ColPosition)
+            _cols.Insert(j, c)
+            ColPosition = j
+            Renumber()
+        End Sub
+
+        Private Sub Renumber()
+            For k = 0 To _cols.Count - 1
+                _cols(k).Index = k
+            Next
+        End Sub
+
+        Friend ReadOnly Property Layout As String
+            Get
+                Return String.Join(",", Cols.Select(Function(c) If(c.Visible, "", "-") & c.Name))
+            End Get
+        End Property
+
+        Friend Sub ApplyLayout(ByVal layout As String)
+            Dim names = layout.Split(","c).Select(Function(n) n.TrimStart("-"c)).ToList()
+            Cols.Sort(Function(a, b) names.IndexOf(a.Name).CompareTo(names.IndexOf(b.Name)))
+            Renumber()
+            For Each c In _cols
+                c.Visible = Not layout.Split(","c).Contains("-" & c.Name)
+            Next
+        End Sub
     End Class
 
     Public Class TableCollection

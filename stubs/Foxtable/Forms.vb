@@ -10,6 +10,7 @@ Namespace Foxtable
         Private _opened As Boolean
         Public DropDownBox As New WinForm.DropDownBox
         Public DropTable As Table
+        Friend ReadOnly Trees As New List(Of String())
 
         Public Sub New(ByVal name As String)
             Me.Name = name
@@ -31,6 +32,12 @@ Namespace Foxtable
             If Host.FireFormEvent(Me, "-", "BeforeActive").Cancel Then Return
             _opened = True
             Host.Print("打开窗口 " & Name)
+            For Each t In Trees
+                Dim tv = CType(Controls(t(0)), WinForm.TreeView)
+                Dim source = DataTables(t(1))
+                tv.BuildTree(New DataTable(t(1), source.ConnectionName, Connections(source.ConnectionName).Query("SELECT * FROM [" & t(1) & "]")), t(2))
+                If t.Length > 3 Then tv.Nodes.Insert(t(3), 0)
+            Next
             For Each ev In {"Load", "AfterLoad", "Activated"}
                 Host.FireFormEvent(Me, "-", ev)
             Next
@@ -64,10 +71,25 @@ End Namespace
 
 Namespace Foxtable.WinForm
 
-    ''' <summary>A control: Value and Text are one value; ComboList items are split by "|".</summary>
+    ''' <summary>
+    ''' A control: Value and Text are one value, a bound control's the cell of its table's current row;
+    ''' ComboList items are split by "|".
+    ''' </summary>
     Public Class Control
         Public Name As String
-        Public Value As Object
+        Public Binding As String()
+        Private _value As Object
+
+        Public Property Value As Object
+            Get
+                If Binding Is Nothing Then Return _value
+                Dim r = Tables(Binding(0)).Current
+                Return If(r Is Nothing, Nothing, r(Binding(1)))
+            End Get
+            Set(ByVal v As Object)
+                If Binding Is Nothing Then _value = v Else Tables(Binding(0)).Current(Binding(1)) = v
+            End Set
+        End Property
         Public Enabled As Boolean = True
         Public Visible As Boolean = True
         Public ComboList As String = ""
@@ -104,7 +126,7 @@ Namespace Foxtable.WinForm
         End Property
 
         Public Overridable Function Describe() As String
-            Return Text
+            Return Text & If(ComboList > "", " [列表 " & ComboList & "]", "") & If(Enabled, "", " [禁用]") & If(Visible, "", " [隐藏]")
         End Function
     End Class
 

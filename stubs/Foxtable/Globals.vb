@@ -73,22 +73,59 @@ Namespace Foxtable
 
         Public ReadOnly Property ModifierKey As System.Windows.Forms.Keys
             Get
-                Throw New NotImplementedException("issue 8")
+                Return System.Windows.Forms.Control.ModifierKeys
             End Get
         End Property
 
-        Public ReadOnly Property ComputerId As String
-            Get
-                Throw New NotImplementedException("issue 5")
-            End Get
-        End Property
-
-        Public Function EncryptText(ByVal text As String, ByVal key1 As String, ByVal key2 As String) As String
-            Throw New NotImplementedException("issue 5")
+        ''' <summary>The VB runtime's StrConv, but Simplified and Traditional Chinese through ICU's uconv.</summary>
+        Public Function StrConv(ByVal str As String, ByVal conversion As VbStrConv, Optional ByVal localeID As Integer = 0) As String
+            If conversion = VbStrConv.SimplifiedChinese Then Return chs2py.Transliterate("Traditional-Simplified", str)
+            If conversion = VbStrConv.TraditionalChinese Then Return chs2py.Transliterate("Simplified-Traditional", str)
+            Return Microsoft.VisualBasic.Strings.StrConv(str, conversion, localeID)
         End Function
 
+        ''' <summary>This machine's identity: /etc/machine-id where it has one, else its name.</summary>
+        Public ReadOnly Property ComputerId As String
+            Get
+                Dim id = If(File.Exists("/etc/machine-id"), File.ReadAllText("/etc/machine-id").Trim(), "")
+                Return If(id > "", id, Environment.MachineName)
+            End Get
+        End Property
+
+        ''' <summary>AES, its key and IV hashed from the two strings.</summary>
+        Private Function Cipher(ByVal key1 As String, ByVal key2 As String) As Security.Cryptography.Aes
+            Dim a = Security.Cryptography.Aes.Create()
+            a.Key = Security.Cryptography.SHA256.Create().ComputeHash(System.Text.Encoding.UTF8.GetBytes(key1))
+            a.IV = Security.Cryptography.MD5.Create().ComputeHash(System.Text.Encoding.UTF8.GetBytes(key2))
+            Return a
+        End Function
+
+        ''' <summary>The text enciphered by the two keys, as Base64; the same text gives the same result, "" stays "".</summary>
+        Public Function EncryptText(ByVal text As String, ByVal key1 As String, ByVal key2 As String) As String
+            If text = "" Then Return ""
+            Dim b = System.Text.Encoding.UTF8.GetBytes(text)
+            Using a = Cipher(key1, key2), t = a.CreateEncryptor()
+                Return Convert.ToBase64String(t.TransformFinalBlock(b, 0, b.Length))
+            End Using
+        End Function
+
+        ''' <summary>The text back, or "" for anything that EncryptText did not make with these keys.</summary>
         Public Function DecryptText(ByVal text As String, ByVal key1 As String, ByVal key2 As String) As String
-            Throw New NotImplementedException("issue 5")
+            Try
+                Dim b = Convert.FromBase64String(text)
+                Using a = Cipher(key1, key2), t = a.CreateDecryptor()
+                    Dim plain = System.Text.Encoding.UTF8.GetString(t.TransformFinalBlock(b, 0, b.Length))
+                    Return If(EncryptText(plain, key1, key2) = text, plain, "")
+                End Using
+            Catch
+                Return ""
+            End Try
+        End Function
+
+        ''' <summary>WMI ("winmgmts:…") is the stand-in Wmi; any other path goes to the VB runtime.</summary>
+        Public Function GetObject(Optional ByVal PathName As String = Nothing, Optional ByVal [Class] As String = Nothing) As Object
+            If PathName IsNot Nothing AndAlso PathName.StartsWith("winmgmts:", StringComparison.OrdinalIgnoreCase) Then Return New Wmi
+            Return Interaction.GetObject(PathName, [Class])
         End Function
 
         Public ReadOnly ProjectConfig As New ProjectConfiguration
@@ -103,13 +140,27 @@ Namespace Foxtable
         End Class
     End Module
 
+    ''' <summary>The project's settings, lines "name&lt;TAB&gt;value" in config.txt of the project folder.</summary>
     Public Class ProjectConfiguration
+        Private Function Values() As Dictionary(Of String, String)
+            Dim d As New Dictionary(Of String, String)
+            If File.Exists(ProjectPath & "config.txt") Then
+                For Each l In File.ReadAllLines(ProjectPath & "config.txt").Select(Function(x) x.Split({vbTab(0)}, 2))
+                    d(l(0)) = l(1)
+                Next
+            End If
+            Return d
+        End Function
+
         Public Function GetConfigValue(ByVal name As String, ByVal defaultValue As String) As String
-            Throw New NotImplementedException("issue 5")
+            Dim v As String = Nothing
+            Return If(Values().TryGetValue(name, v), v, defaultValue)
         End Function
 
         Public Sub SaveConfigValue(ByVal name As String, ByVal value As String)
-            Throw New NotImplementedException("issue 5")
+            Dim d = Values()
+            d(name) = value
+            File.WriteAllLines(ProjectPath & "config.txt", d.Select(Function(p) p.Key & vbTab & p.Value))
         End Sub
     End Class
 
@@ -158,17 +209,18 @@ Namespace Foxtable
         End Sub
 
         Public Sub Update()
-            Throw New NotImplementedException("issue 3")
+            Host.SaveLayout()
         End Sub
     End Class
 
     Public Class ColumnCommands
+        ''' <summary>Moves the current column of the main table.</summary>
         Public Sub MoveLeft()
-            Throw New NotImplementedException("issue 3")
+            MainTable.MoveColumn(-1)
         End Sub
 
         Public Sub MoveRight()
-            Throw New NotImplementedException("issue 3")
+            MainTable.MoveColumn(1)
         End Sub
     End Class
 

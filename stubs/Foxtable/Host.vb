@@ -87,10 +87,18 @@ Namespace Foxtable
                     Case "global" : GlobalCode = Part(w(1))
                     Case "form" : Forms.Add(w(1), New Form(w(1)))
                     Case "control"
-                        Dim c = CType(Activator.CreateInstance(GetType(WinForm.Control).Assembly.GetType("Foxtable.WinForm." & w(3), True)), WinForm.Control)
-                        c.Name = w(2)
-                        Forms(w(1)).Controls.Add(w(2), c)
+                        For Each n In w.Skip(3)
+                            Dim c = CType(Activator.CreateInstance(GetType(WinForm.Control).Assembly.GetType("Foxtable.WinForm." & w(2), True)), WinForm.Control)
+                            c.Name = n.Split("="c)(0)
+                            If n.Contains("=") Then c.Binding = n.Split("="c)(1).Split(":"c)
+                            Forms(w(1)).Controls.Add(c.Name, c)
+                        Next
+                    Case "tree" : Forms(w(1)).Trees.Add(w.Skip(2).ToArray())
                 End Select
+                If w(0) = "on" AndAlso w(1).StartsWith("form:") AndAlso w(1).Contains(".") Then
+                    Dim fc = w(1).Substring(5).Split("."c)
+                    If Not Forms(fc(0)).Controls.ContainsKey(fc(1)) Then Forms(fc(0)).Controls.Add(fc(1), New WinForm.Control With {.Name = fc(1)})
+                End If
             Next
             For Each w In lines.Where(Function(x) x(0) = "source")
                 Dim e = Fire("project|BeforeConnectOuterDataSource", Sub(a)
@@ -129,6 +137,17 @@ Namespace Foxtable
                         End If
                 End Select
             Next
+            If File.Exists(ProjectPath & "layout.txt") Then
+                For Each l In File.ReadAllLines(ProjectPath & "layout.txt").Select(Function(x) x.Split(vbTab(0)))
+                    If Tables.ContainsKey(l(0)) Then Tables(l(0)).ApplyLayout(l(1))
+                Next
+            End If
+        End Sub
+
+        ''' <summary>Keeps each table's column order and visibility in layout.txt for the next open.</summary>
+        Friend Shared Sub SaveLayout()
+            File.WriteAllLines(ProjectPath & "layout.txt", Tables.Values.Select(Function(t) t.Name & vbTab & t.Layout))
+            Print("布局已保存")
         End Sub
 
         Private Shared Sub Bind(ByVal key As String, ByVal m As MethodInfo)
@@ -207,9 +226,10 @@ Namespace Foxtable
                 Case "set" : Forms(arg(1)).Controls(arg(2)).Value = arg(3)
                 Case "get" : Print(Forms(arg(1)).Controls(arg(2)).Describe())
                 Case "click" : FireFormEvent(Forms(arg(1)), arg(2), "Click")
-                Case "fire" : FireFormEvent(Forms(arg(1)), arg(2), arg(3))
+                Case "fire" : FireFormEvent(Forms(arg(1)), arg(2), arg(3), Sub(e) e.Selected = (arg(4) <> "cancel"))
                 Case "node" : Node(Forms(arg(1)), arg(2), arg(3), arg(4))
                 Case "select"
+                    If arg(3) > "" Then Tables(arg(1)).ColPosition = Tables(arg(1)).Cols(arg(3)).Index
                     Tables(arg(1)).Position = CInt(arg(2))
                     ShowRow(Tables(arg(1)).Current)
                 Case "cell" : Cell(Tables(arg(1)), arg(2), arg(3))
@@ -235,8 +255,9 @@ Namespace Foxtable
             Return Convert.ToString(v, Globalization.CultureInfo.InvariantCulture)
         End Function
 
-        Private Shared Function RowText(ByVal r As System.Data.DataRow, Optional ByVal style As Func(Of String, String) = Nothing) As String
-            Return String.Join(" | ", r.Table.Columns.Cast(Of System.Data.DataColumn).Where(Function(c) Not IsDBNull(r(c)) AndAlso r(c).ToString() > "").Select(Function(c) c.ColumnName & "=" & Describe(r(c)) & If(style Is Nothing, "", style(c.ColumnName))))
+        Private Shared Function RowText(ByVal r As System.Data.DataRow, Optional ByVal style As Func(Of String, String) = Nothing, Optional ByVal columns As IEnumerable(Of String) = Nothing) As String
+            If columns Is Nothing Then columns = r.Table.Columns.Cast(Of System.Data.DataColumn).Select(Function(c) c.ColumnName)
+            Return String.Join(" | ", columns.Where(Function(c) Not IsDBNull(r(c)) AndAlso r(c).ToString() > "").Select(Function(c) c & "=" & Describe(r(c)) & If(style Is Nothing, "", style(c))))
         End Function
 
         Private Shared Sub ShowRow(ByVal r As Row)
@@ -257,7 +278,7 @@ Namespace Foxtable
                                                                                                           e.Col = t.Cols(c)
                                                                                                       End Sub).Style
                                                         Return If(s > "", " {" & s & "}", "")
-                                                    End Function))
+                                                    End Function, t.Cols.Where(Function(c) c.Visible).Select(Function(c) c.Name)))
             Next
         End Sub
 
