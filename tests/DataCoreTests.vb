@@ -2,15 +2,6 @@
 Public Class DataCoreTests
     Inherits HostTest
 
-    Private Sub Seed(ByVal ParamArray sql() As String)
-        For Each s In sql
-            Scalar(s)
-        Next
-        For Each t In DataTables.Values
-            t.Load()
-        Next
-    End Sub
-
     <Fact>
     Public Sub J1_OpenGivesTheSourcesTheirFilesAndLeavesThreeTablesUnloaded()
         Assert.Contains("数据源 lawfare: " & Path.Combine(Folder, "lawfare.mdb"), Opening)

@@ -5,15 +5,6 @@ Imports NPOI.SS.UserModel
 Public Class FileTests
     Inherits HostTest
 
-    Private Sub Seed(ByVal ParamArray sql() As String)
-        For Each s In sql
-            Scalar(s)
-        Next
-        For Each t In DataTables.Values
-            t.Load()
-        Next
-    End Sub
-
     Private Shared Function Sheet(ByVal file As String) As ISheet
         Using f = IO.File.OpenRead(file)
             Return New HSSFWorkbook(f).GetSheetAt(0)

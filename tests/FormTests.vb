@@ -2,15 +2,6 @@
 Public Class FormTests
     Inherits HostTest
 
-    Private Sub Seed(ByVal ParamArray sql() As String)
-        For Each s In sql
-            Scalar(s)
-        Next
-        For Each t In DataTables.Values
-            t.Load()
-        Next
-    End Sub
-
     Private Function Count(ByVal table As String) As Long
         Return CLng(Scalar("select count(*) from {" & table & "}"))
     End Function

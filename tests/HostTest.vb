@@ -30,6 +30,16 @@ Public MustInherit Class HostTest
         Return New SQLCommand With {.ConnectionName = connection, .CommandText = sql}.ExecuteScalar()
     End Function
 
+    ''' <summary>Runs the SQL on sqldb, then loads every table again.</summary>
+    Protected Sub Seed(ByVal ParamArray sql() As String)
+        For Each s In sql
+            Scalar(s)
+        Next
+        For Each t In DataTables.Values
+            t.Load()
+        Next
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Host.Close()
         Directory.Delete(Folder, True)

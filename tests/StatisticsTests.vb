@@ -2,15 +2,6 @@
 Public Class StatisticsTests
     Inherits HostTest
 
-    Private Sub Seed(ByVal ParamArray sql() As String)
-        For Each s In sql
-            Scalar(s)
-        Next
-        For Each t In DataTables.Values
-            t.Load()
-        Next
-    End Sub
-
     ''' <summary>Five cases of year y (4 types; 代理费 73000) and three of y - 1.</summary>
     Private Sub Cases(ByVal y As Integer)
         Dim p = y - 1

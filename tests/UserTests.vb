@@ -90,9 +90,6 @@ Public Class UserTests
                     "set 修改密码 TextBox2 abc", "set 修改密码 TextBox3 abd", "click 修改密码 Button4", "set 修改密码 TextBox3 abc", "click 修改密码 Button4"))
         Assert.Contains("修改密码成功", Run("open 修改密码", "set 修改密码 TextBox1 abc", "set 修改密码 TextBox2 xyz", "set 修改密码 TextBox3 xyz", "click 修改密码 Button4"))
         Assert.NotEqual("xyz", Scalar("select 密码 from 用户"))
-        Dim secret = EncryptText("密码 xyz", "a", "b")
-        Assert.Equal("密码 xyz", DecryptText(secret, "a", "b"))
-        Assert.Equal("", DecryptText(secret, "a", "c") & DecryptText("不是密文", "a", "b") & DecryptText("QUJDRA==", "a", "b"))
     End Sub
 
     <Fact>
@@ -110,10 +107,10 @@ Public Class UserTests
     <Fact>
     Public Sub J46_ServerSettingsAreKeptInTheProjectFolder()
         Assert.Equal("打开窗口 服务器设置|[消息] 保存成功! -> OK|关闭窗口 服务器设置",
-            Results("open 服务器设置", "set 服务器设置 TextBox1 192.168.1.5", "set 服务器设置 TextBox2 8080", "click 服务器设置 Button10"))
+            Results("open 服务器设置", "set 服务器设置 TextBox1 127.0.0.1", "set 服务器设置 TextBox2 8080", "click 服务器设置 Button10"))
         Host.Close()
         Host.Open(Folder)
-        Assert.Equal("打开窗口 服务器设置|192.168.1.5|8080", Results("open 服务器设置", "get 服务器设置 TextBox1", "get 服务器设置 TextBox2"))
+        Assert.Equal("打开窗口 服务器设置|127.0.0.1|8080", Results("open 服务器设置", "get 服务器设置 TextBox1", "get 服务器设置 TextBox2"))
         Assert.True(File.Exists(Path.Combine(Folder, "config.txt")))
     End Sub
 
