@@ -1,4 +1,4 @@
-' Stand-in for the host platform (not the real host): helpers of its class library (issue 8).
+' Stand-in for the host platform (not the real host): helpers of its class library.
 ' Pinyin and Chinese script conversion hand on to ICU's uconv (Debian's icu-devtools); FTPClient uses
 ' System.Net's FTP.
 Imports System.Net

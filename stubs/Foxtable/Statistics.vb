@@ -1,4 +1,4 @@
-' Stand-in for the host platform (not the real host): table builders and charts (issue 4).
+' Stand-in for the host platform (not the real host): table builders and charts.
 
 Namespace Foxtable
 
@@ -10,16 +10,11 @@ Namespace Foxtable
     Public Enum CompassEnum
         East
         North
-        South
-        West
     End Enum
 
     Public Enum AggregateEnum
         Sum
         Count
-        Average
-        Max
-        Min
     End Enum
 
     Public Enum DateGroupEnum
@@ -30,9 +25,6 @@ Namespace Foxtable
 
     Public Enum JoinModeEnum
         LeftJoin
-        InnerJoin
-        LeftIsThere
-        LeftIsNotThere
     End Enum
 
     ''' <summary>A new DataTable of the columns defined; Build registers it and its Table under the name.</summary>
@@ -93,18 +85,12 @@ Namespace Foxtable
         Public Column, Caption, Expression As String
         Public Aggregate As AggregateEnum
 
-        ''' <summary>Empty values are left out; with no value left, Count is 0 and the others are empty.</summary>
+        ''' <summary>Empty values are left out; with no value left, Count is 0 and Sum is empty.</summary>
         Friend Function Compute(ByVal rows As IEnumerable(Of System.Data.DataRow)) As Object
             Dim present = rows.Select(Function(r) r(Column)).Where(Function(v) Not IsDBNull(v)).ToList()
             If Aggregate = AggregateEnum.Count Then Return present.Count
             If present.Count = 0 Then Return DBNull.Value
-            Dim values = present.Select(Function(v) CDbl(v))
-            Select Case Aggregate
-                Case AggregateEnum.Sum : Return values.Sum()
-                Case AggregateEnum.Average : Return values.Average()
-                Case AggregateEnum.Max : Return values.Max()
-                Case Else : Return values.Min()
-            End Select
+            Return present.Sum(Function(v) CDbl(v))
         End Function
     End Class
 
@@ -224,10 +210,9 @@ Namespace Foxtable
             _table = table
         End Sub
 
-        ''' <summary>Joins table2 to table1 (LeftJoin or InnerJoin); the groups and totals read the first table's columns.</summary>
+        ''' <summary>Left-joins table2 to table1; the groups and totals read the first table's columns.</summary>
         Public Sub AddTable(ByVal table1 As String, ByVal col1 As String, ByVal table2 As String, ByVal col2 As String, ByVal mode As JoinModeEnum)
-            If mode <> JoinModeEnum.LeftJoin AndAlso mode <> JoinModeEnum.InnerJoin Then Throw New NotImplementedException(mode.ToString())
-            _joins &= If(mode = JoinModeEnum.LeftJoin, " LEFT JOIN [", " INNER JOIN [") & table2 & "] ON [" & table1 & "].[" & col1 & "] = [" & table2 & "].[" & col2 & "]"
+            _joins &= " LEFT JOIN [" & table2 & "] ON [" & table1 & "].[" & col1 & "] = [" & table2 & "].[" & col2 & "]"
         End Sub
 
         Public Function BuildDataSource() As DataTable

@@ -1,4 +1,4 @@
-' Stand-in for the outside library ShareLibriay (not the real one): file download (issue 8) with
+' Stand-in for the outside library ShareLibriay (not the real one): file download with
 ' WebClient; the '\' that 008 puts into an address is turned into '/' for Mono.
 
 Namespace ShareLibriay
