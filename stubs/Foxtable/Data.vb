@@ -613,19 +613,30 @@ Namespace Foxtable
         End Function
     End Class
 
+    ''' <summary>A part of a date stored as ISO text; null stays null.</summary>
+    Public MustInherit Class SqlDatePart
+        Inherits SqliteFunction
+
+        Protected MustOverride Function Part(ByVal d As Date) As Integer
+
+        Public Overrides Function Invoke(ByVal args() As Object) As Object
+            Return If(IsDBNull(args(0)) OrElse args(0) Is Nothing, DBNull.Value, CObj(Part(Date.Parse(CStr(args(0)), Globalization.CultureInfo.InvariantCulture))))
+        End Function
+    End Class
+
     <SqliteFunction(Name:="Year", Arguments:=1, FuncType:=FunctionType.Scalar)>
     Public Class SqlYear
-        Inherits SqliteFunction
-        Public Overrides Function Invoke(ByVal args() As Object) As Object
-            Return If(IsDBNull(args(0)) OrElse args(0) Is Nothing, DBNull.Value, CObj(Date.Parse(CStr(args(0)), Globalization.CultureInfo.InvariantCulture).Year))
+        Inherits SqlDatePart
+        Protected Overrides Function Part(ByVal d As Date) As Integer
+            Return d.Year
         End Function
     End Class
 
     <SqliteFunction(Name:="Month", Arguments:=1, FuncType:=FunctionType.Scalar)>
     Public Class SqlMonth
-        Inherits SqliteFunction
-        Public Overrides Function Invoke(ByVal args() As Object) As Object
-            Return If(IsDBNull(args(0)) OrElse args(0) Is Nothing, DBNull.Value, CObj(Date.Parse(CStr(args(0)), Globalization.CultureInfo.InvariantCulture).Month))
+        Inherits SqlDatePart
+        Protected Overrides Function Part(ByVal d As Date) As Integer
+            Return d.Month
         End Function
     End Class
 
