@@ -26,8 +26,14 @@ Public MustInherit Class HostTest
         Return Output.ToString()
     End Function
 
-    Protected Function Scalar(ByVal sql As String, Optional ByVal connection As String = "sqldb") As Object
-        Return New SQLCommand With {.ConnectionName = connection, .CommandText = sql}.ExecuteScalar()
+    ''' <summary>The first value of the SQL on the connection, the values bound as @p0, @p1, ….</summary>
+    Protected Function Scalar(ByVal sql As String, ByVal connection As String, ByVal ParamArray values() As Object) As Object
+        Dim v = Connections(connection).Execute(sql, values, True)
+        Return If(IsDBNull(v), Nothing, v)
+    End Function
+
+    Protected Function Scalar(ByVal sql As String) As Object
+        Return Scalar(sql, "sqldb")
     End Function
 
     ''' <summary>Runs the SQL on sqldb, then loads every table again.</summary>

@@ -73,10 +73,14 @@ Public Class UserTests
 
     <Fact>
     Public Sub J43_AWrongRegistrationCodeIsRefusedAndCheckregAnswersZero()
+        ' Codes that the password screens make: the machine code and "<date><user name>" enciphered.
+        Run("open 修改密码", "set 修改密码 TextBox2 " & ComputerId, "set 修改密码 TextBox3 " & ComputerId, "click 修改密码 Button4", "open 用户管理",
+            "open 增加用户", "set 增加用户 UserName 张三", "set 增加用户 UserGroup 普通用户", "set 增加用户 PassWord 2030-01-01admin", "click 增加用户 Button2")
+        Dim machineCode = CStr(Scalar("select 密码 from 用户")), userCode = CStr(Scalar("select Password from Users where Name = '张三'"))
         Assert.Equal("打开窗口 软件注册|" & ComputerId & "|[消息] 注册码不正确,请重新输入! -> OK|[消息] 注册码不正确,请重新输入! -> OK|0",
-            Results("open 软件注册", "get 软件注册 TextBox1", "set 软件注册 TextBox2 不是注册码", "click 软件注册 Button2", "set 软件注册 TextBox2 """"",
-                    "set 软件注册 TextBox3 2030-01-01", "set 软件注册 TextBox4 QUJDRA==", "click 软件注册 Button2", "call checkreg"))
-        Scalar("update 用户 set rtype = '1', rcode = 'QUJDRA==', cid = '" & ComputerId & "'")
+            Results("open 软件注册", "get 软件注册 TextBox1", "set 软件注册 TextBox2 " & machineCode, "click 软件注册 Button2", "set 软件注册 TextBox2 """"",
+                    "set 软件注册 TextBox3 2030-01-01", "set 软件注册 TextBox4 " & userCode, "click 软件注册 Button2", "call checkreg"))
+        Scalar("update 用户 set rtype = '1', rcode = @p0, cid = @p1", "sqldb", machineCode, ComputerId)
         DataTables("用户").Load()
         Assert.Equal("0|打开窗口 关于|http://www.vendor.example/lvshiziliao/2018/0417/78.html", Results("call checkreg", "open 关于", "get 关于 WebBrowser1"))
         Assert.Equal("关于", Forms("关于").Text)

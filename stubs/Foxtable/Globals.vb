@@ -109,17 +109,12 @@ Namespace Foxtable
             End Using
         End Function
 
-        ''' <summary>The text back, or "" for anything that EncryptText did not make with these keys.</summary>
+        ''' <summary>
+        ''' Stand-in for the maker's decipher of registration codes, which cannot be had: only the
+        ''' licence check calls it, and it refuses every text ("").
+        ''' </summary>
         Public Function DecryptText(ByVal text As String, ByVal key1 As String, ByVal key2 As String) As String
-            Try
-                Dim b = Convert.FromBase64String(text)
-                Using a = Cipher(key1, key2), t = a.CreateDecryptor()
-                    Dim plain = System.Text.Encoding.UTF8.GetString(t.TransformFinalBlock(b, 0, b.Length))
-                    Return If(EncryptText(plain, key1, key2) = text, plain, "")
-                End Using
-            Catch
-                Return ""
-            End Try
+            Return ""
         End Function
 
         ''' <summary>WMI ("winmgmts:…") is the stand-in Wmi; any other path goes to the VB runtime.</summary>
