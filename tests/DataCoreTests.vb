@@ -87,12 +87,14 @@ Public Class DataCoreTests
 
     <Fact>
     Public Sub J8_AttachmentsGoUnderTheCaseNameOrAreRefused()
-        Dim file = Path.Combine(Folder, "a.txt")
+        Dim file = Path.Combine(Folder, "a.txt"), second = Path.Combine(Folder, "b.txt")
         IO.File.WriteAllText(file, "x")
+        IO.File.WriteAllText(second, "y")
         Seed("insert into 案件信息(系统编号,案件名称) values ('C1','合同纠纷'),('C2',NULL)",
              "insert into 案例法规库(案件编号,主题) values ('C1','三')")
-        Run("select 案件信息 0", "attach 案件信息 附件 " & file, "attach 案件信息.案例法规库 附件 " & file)
-        Assert.True(IO.File.Exists(Path.Combine(Folder, "Attachments", "合同纠纷", "a.txt")))
+        Run("select 案件信息 0", "attach 案件信息 附件 " & file, "attach 案件信息 附件 " & second, "attach 案件信息.案例法规库 附件 " & file)
+        Assert.True(IO.File.Exists(Path.Combine(Folder, "Attachments", "合同纠纷", "b.txt")))
+        Assert.Equal(Path.Combine("合同纠纷", "a.txt") & vbCrLf & Path.Combine("合同纠纷", "b.txt"), Tables("案件信息").Current("附件"))
         Assert.True(IO.File.Exists(Path.Combine(Folder, "Attachments", "案例法规库", "a.txt")))
         Dim out = Run("select 案件信息 1", "attach 案件信息 附件 " & file)
         Assert.Contains("请先输入案件名称,系统会按照案件建立文件夹!", out)

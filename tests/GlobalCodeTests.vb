@@ -125,14 +125,15 @@ Public Class GlobalCodeTests
             Assert.Equal(zip, File.ReadAllBytes(Path.Combine(got, name)))
         Next
 
-        ' Accepted: the child host is killed; ExtractFiles unzips into the project, deletes the zip and starts Foxtable.exe again (no arguments: it prints its usage).
+        ' Accepted: the child host is killed; ExtractFiles unzips into the project, deletes the zip and starts Foxtable.exe again, which opens the project it opened last.
         Source(srv, False, "2030-01-01")
         File.WriteAllText(Path.Combine(Folder, "script.txt"), "answer yes" & vbLf & "run Update" & vbLf)
-        Dim child = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("mono", Path.Combine(ApplicationPath, "Foxtable.exe") & " " & Folder & " " & Path.Combine(Folder, "script.txt")) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-        Dim out = child.StandardOutput.ReadToEndAsync(), err = child.StandardError.ReadToEndAsync()
-        Assert.True(Threading.Tasks.Task.WaitAll({out, err}, 60000))
+        Dim child = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("mono", Path.Combine(ApplicationPath, "Foxtable.exe") & " " & Folder & " " & Path.Combine(Folder, "script.txt")) With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True})
+        child.StandardInput.Close()
+        Dim out = child.StandardOutput.ReadToEndAsync()
+        Assert.True(out.Wait(60000))
         Assert.Contains("-> Yes", out.Result)
-        Assert.Contains("用法: Foxtable.exe", err.Result)
+        Assert.Equal(3, out.Result.Split({"数据源 lawfare: " & Path.Combine(Folder, "lawfare.mdb")}, StringSplitOptions.None).Length)
         Assert.Equal("v2", File.ReadAllText(Path.Combine(Folder, "new.txt")))
         Assert.Empty(Directory.GetFiles(Folder, "*.zip"))
     End Sub

@@ -19,14 +19,18 @@ Namespace Foxtable
             End Get
         End Property
 
+        ''' <summary>Started without a folder, the host opens the one it opened last, kept beside the program.</summary>
         <STAThread>
         Public Shared Function Main(ByVal args() As String) As Integer
-            If args.Length = 0 Then
-                Console.Error.WriteLine("用法: Foxtable.exe <项目文件夹> [命令文件]")
+            Dim last = Path.Combine(ApplicationPath, "lastproject.txt")
+            Dim folder = If(args.Length > 0, args(0), If(File.Exists(last), File.ReadAllText(last), ""))
+            If Not Directory.Exists(folder) Then
+                Console.Error.WriteLine("用法: Foxtable.exe [项目文件夹] [命令文件]")
                 Return 2
             End If
+            File.WriteAllText(last, Path.GetFullPath(folder))
             Console.OutputEncoding = New Text.UTF8Encoding(False)
-            Open(args(0))
+            Open(folder)
             Dim input As TextReader = If(args.Length > 1, New StreamReader(args(1)), Console.In)
             Do Until Closed
                 Dim line = input.ReadLine()
@@ -246,7 +250,7 @@ Namespace Foxtable
         End Sub
 
         Private Shared Function Describe(ByVal v As Object) As String
-            If v Is Nothing OrElse IsDBNull(v) Then Return "(空)"
+            If v Is Nothing OrElse IsDBNull(v) OrElse (TypeOf v Is Char AndAlso CChar(v) = ChrW(0)) Then Return "(空)"
             If TypeOf v Is Date Then Return If(CDate(v).TimeOfDay.Ticks = 0, CDate(v).ToString("yyyy-MM-dd"), CDate(v).ToString("yyyy-MM-dd HH:mm:ss"))
             If TypeOf v Is DataTable Then
                 Dim t = CType(v, DataTable)
@@ -293,7 +297,7 @@ Namespace Foxtable
             ShowRow(t.Current)
         End Sub
 
-        ''' <summary>BeforeAttachFile may cancel or name a subfolder; the file is copied under Attachments.</summary>
+        ''' <summary>BeforeAttachFile may cancel or name a subfolder; the file is copied under Attachments and added to the cell's list, one a line.</summary>
         Private Shared Sub Attach(ByVal t As Table, ByVal col As String, ByVal file As String)
             Dim e = FireTableEvent(t.Name, "BeforeAttachFile", t, Sub(a)
                                                                     a.DataRow = t.Current.DataRow
@@ -308,7 +312,7 @@ Namespace Foxtable
             Dim target = Path.Combine(ProjectPath & "Attachments", relative)
             Directory.CreateDirectory(Path.GetDirectoryName(target))
             IO.File.Copy(file, target, True)
-            t.Current(col) = relative
+            t.Current(col) = If(t.Current(col) > "", t.Current(col) & vbCrLf, "") & relative
             Print("附件: " & target)
         End Sub
 
