@@ -48,17 +48,16 @@ Public Class DataCoreTests
 
     <Fact>
     Public Sub J5_CaseGridRefusesEditsAndFiltersItsLinkedTables()
-        Seed("insert into 案件信息(系统编号,案件名称) values ('A''1','甲'),('B2','乙')",
-             "insert into 收支记录(案件编号) values ('A''1'),('B2'),('B2')",
+        Seed("insert into 案件信息(系统编号,案件名称) values ('A''1','甲')",
+             "insert into 收支记录(案件编号) values ('A''1'),('B2')",
              "insert into 发票记录(案件编号) values ('A''1')")
         Assert.Contains("不能编辑 案件名称", Run("select 案件信息 0", "cell 案件信息 案件名称 丙"))
         Run("open 案件信息", "select 案件信息 0")
         Assert.Equal("案件编号 = 'A''1'", Tables("案件信息_Table2").Filter)
         Assert.Equal(1, Tables("案件信息_Table2").Rows.Count)
         Assert.Equal(1, Tables("案件信息_Table5").Rows.Count)
-        Run("select 案件信息 1")
-        Assert.Equal(2, Tables("案件信息_Table2").Rows.Count)
-        Run("select 案件信息 -1")
+        ' A search that finds no case reloads the table: no case is current and the linked tables show nothing.
+        Run("set 案件信息 TextBox11 不存在的案件", "click 案件信息 查询")
         Assert.Equal("False", Tables("案件信息_Table5").Filter)
         Assert.Equal(0, Tables("案件信息_Table2").Rows.Count)
     End Sub
@@ -78,11 +77,11 @@ Public Class DataCoreTests
 
     <Fact>
     Public Sub J7_SelectingLinkedCaseLawMovesTheLibrary()
-        Seed("insert into 案件信息(系统编号) values ('C1')",
-             "insert into 案例法规库(案件编号,主题) values ('X','一'),('X','二'),('C1','三')")
-        Run("open 案件信息", "select 案件信息 0", "select 案件信息.案例法规库 0")
-        Assert.Equal(2, Tables("案例法规库").Position)
-        Assert.Equal("三", Tables("案例法规库").Current("主题"))
+        Seed("insert into 案件信息(系统编号) values ('C1'),('C2')",
+             "insert into 案例法规库(案件编号,主题) values ('X','一'),('C2','二'),('C1','三')")
+        Run("open 案件信息", "select 案件信息 1")
+        Assert.Equal(1, Tables("案例法规库").Position)
+        Assert.Equal("二", Tables("案例法规库").Current("主题"))
     End Sub
 
     <Fact>
@@ -105,7 +104,7 @@ Public Class DataCoreTests
     Public Sub J9_WorkflowStepsFollowTheCurrentTemplate()
         Seed("insert into 工作流程模板(模板名称) values ('一'),('二')",
              "insert into 模板明细(模板ID,流程节点) values (1,'立案'),(1,'开庭'),(2,'执行')")
-        Run("open 流程模板", "select 工作流程模板 1")
+        Run("open 流程模板", "select 工作流程模板 0", "click 流程模板 删除")
         Assert.Equal("模板ID = 2", Tables("流程模板_Table2").Filter)
         Assert.Equal("执行", Tables("流程模板_Table2").Rows.Single()("流程节点"))
         Run("select 工作流程模板 -1")

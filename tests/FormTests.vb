@@ -170,12 +170,14 @@ Public Class FormTests
     <Fact>
     Public Sub J21_IncomeAndExpense()
         Dim year = Date.Today.Year
-        Seed("insert into 收支记录(发生日期,收支方向,收入金额) values ('" & year & "-01-02',NULL,1),('" & (year - 1) & "-06-01',NULL,2)")
+        Scalar("insert into 收支记录(发生日期,收支方向,收入金额) values (@p0,NULL,1),(@p1,NULL,2)", "sqldb", Date.Today, New Date(year - 1, 6, 1))
+        Seed()
         Run("ribbon 收支管理")
         Assert.Single(Tables("收支记录").Rows)
         Run("set 收支管理 DateTimePicker1 " & (year - 1) & "-01-01", "click 收支管理 Button1")
         Assert.Equal(2, Tables("收支记录").Rows.Count)
-        Run("addnew 收支记录")
+        ' The typed date moves the new row in the view sorted by date; it stays the row that is edited and saved.
+        Run("addnew 收支记录", "set 收支编辑 DateTimePicker1 " & (year - 1) & "-07-01")
         Dim saves = {"请选择【收支类型】", "set 收支编辑 ComboBox2 律师费", "请输入【经办人】", "set 收支编辑 TextBox1 张", "请输入【收入金额】!", "set 收支编辑 NumericComboBox1 0", "请输入【收入金额】!", "set 收支编辑 NumericComboBox1 500", "保存成功!"}
         Run("set 收支编辑 ComboBox1 收入", "fire 收支编辑 ComboBox1 SelectionChangeCommitted")
         Assert.True(Forms("收支编辑").Controls("NumericComboBox1").Enabled)
@@ -202,7 +204,8 @@ Public Class FormTests
     <Fact>
     Public Sub J22_Invoices()
         Dim year = Date.Today.Year
-        Seed("insert into 发票记录(发票日期,发票号) values ('" & year & "-01-02','F1'),('" & (year - 1) & "-06-01','F0')")
+        Scalar("insert into 发票记录(发票日期,发票号) values (@p0,'F1'),(@p1,'F0')", "sqldb", Date.Today, New Date(year - 1, 6, 1))
+        Seed()
         Run("ribbon 发票管理")
         Assert.Equal("F1", Tables("发票记录").Rows.Single()("发票号"))
         Run("set 发票管理 DateTimePicker1 " & (year - 1) & "-01-01", "click 发票管理 Button4")
@@ -219,7 +222,8 @@ Public Class FormTests
     <Fact>
     Public Sub J23_Consultations()
         Dim year = Date.Today.Year
-        Seed("insert into 咨询记录(咨询时间,当事人) values ('" & year & "-01-02','甲'),('" & (year - 1) & "-06-01','乙')")
+        Scalar("insert into 咨询记录(咨询时间,当事人) values (@p0,'甲'),(@p1,'乙')", "sqldb", Date.Today, New Date(year - 1, 6, 1))
+        Seed()
         Run("ribbon 咨询记录")
         Assert.Single(Tables("咨询记录").Rows)
         Run("set 咨询记录 DateTimePicker1 " & (year - 1) & "-01-01", "click 咨询记录 查询")

@@ -131,11 +131,11 @@ Namespace Foxtable
         End Sub
 
         Public Sub Reject()
-            BaseRow.RejectChanges()
+            DataTable.Change(Sub() BaseRow.RejectChanges())
         End Sub
 
         Public Sub Delete()
-            BaseRow.Delete()
+            DataTable.Change(Sub() BaseRow.Delete())
         End Sub
     End Class
 
@@ -197,9 +197,20 @@ Namespace Foxtable
         Public Sub Load()
             Dim sql = "SELECT * FROM [" & Name & "]" & If(LoadFilter > "", " WHERE " & LoadFilter, "")
             Dim fresh = Connections(ConnectionName).Query(sql)
-            BaseTable.Clear()
-            BaseTable.Merge(fresh)
-            BaseTable.AcceptChanges()
+            Change(Sub()
+                       BaseTable.Clear()
+                       BaseTable.Merge(fresh)
+                       BaseTable.AcceptChanges()
+                   End Sub)
+        End Sub
+
+        ''' <summary>Runs a change of the rows; a table whose current row it removes moves to the row now at its place.</summary>
+        Friend Sub Change(ByVal action As Action)
+            Dim shown = Tables.Values.Where(Function(t) t.DataTable Is Me).ToDictionary(Function(t) t, Function(t) t.Position)
+            action()
+            For Each p In shown
+                p.Key.Settle(p.Value)
+            Next
         End Sub
 
         ''' <summary>Writes the added, changed and deleted rows back to the data source.</summary>
@@ -222,6 +233,10 @@ Namespace Foxtable
                                 For Each c In child.DataTable.BaseTable.Select("[" & child.ChildColumn & "] = " & CStr(temporary))
                                     c(child.ChildColumn) = id
                                 Next
+                            Next
+                            ' The current row took its key: CurrentChanged runs again.
+                            For Each t In Tables.Values.Where(Function(x) x.Current IsNot Nothing AndAlso x.Current.BaseRow Is r).ToList()
+                                t.MoveTo(r)
                             Next
                         End If
                     Case System.Data.DataRowState.Modified
@@ -280,7 +295,7 @@ Namespace Foxtable
         Private _dataTable As DataTable
         Private _view As System.Data.DataView
         Private _filter As String = ""
-        Private _position As Integer
+        Private _current As System.Data.DataRow
         ''' <summary>The current column, as an index of Cols.</summary>
         Public ColPosition As Integer
         Private _cols As ColCollection
@@ -298,9 +313,17 @@ Namespace Foxtable
                 _dataTable = value
                 _view = New System.Data.DataView(value.BaseTable)
                 _cols = Nothing
-                _position = 0
+                _current = RowAt(0)
             End Set
         End Property
+
+        ''' <summary>Shows only the children of the parent's current row, the first of them current.</summary>
+        Friend Sub Relate(ByVal parent As Table, ByVal parentColumn As String, ByVal childColumn As String)
+            ParentTable = parent
+            Me.ParentColumn = parentColumn
+            Me.ChildColumn = childColumn
+            _current = RowAt(0)
+        End Sub
 
         Public ReadOnly Property DataTable As DataTable
             Get
@@ -327,6 +350,7 @@ Namespace Foxtable
             End Get
             Set(ByVal value As String)
                 _filter = If(value, "")
+                Settle(0)
             End Set
         End Property
 
@@ -345,24 +369,49 @@ Namespace Foxtable
             End Get
         End Property
 
+        ''' <summary>The row shown at the index; an index past the last row gives the last row, as a grid does.</summary>
+        Private Function RowAt(ByVal index As Integer) As System.Data.DataRow
+            Dim v = View
+            index = Math.Min(index, v.Count - 1)
+            Return If(index >= 0, v(index).Row, Nothing)
+        End Function
+
+        ''' <summary>The index of the current row among the rows shown, -1 when it is not shown.</summary>
         Public Property Position As Integer
             Get
-                Return _position
+                Dim v = View
+                For i = 0 To v.Count - 1
+                    If v(i).Row Is _current Then Return i
+                Next
+                Return -1
             End Get
             Set(ByVal value As Integer)
-                _position = value
-                Host.FireTableEvent(Name, "CurrentChanged", Me, Nothing)
+                MoveTo(RowAt(value))
             End Set
         End Property
 
-        ''' <summary>The row at Position; a position past the last row falls back to the last row, as a grid does.</summary>
+        ''' <summary>The current row is the row itself: an edit that moves it in the sort order or out of the filter leaves it current.</summary>
         Public ReadOnly Property Current As Row
             Get
-                Dim v = View
-                If _position >= v.Count Then _position = v.Count - 1
-                Return If(_position >= 0 AndAlso _position < v.Count, New Row(_dataTable, v(_position).Row), Nothing)
+                Return If(_current Is Nothing, Nothing, New Row(_dataTable, _current))
             End Get
         End Property
+
+        ''' <summary>Makes the row current and runs CurrentChanged; the relation tables below follow.</summary>
+        Friend Sub MoveTo(ByVal r As System.Data.DataRow)
+            _current = r
+            Host.FireTableEvent(Name, "CurrentChanged", Me, Nothing)
+            For Each child In Tables.Values.Where(Function(t) t.ParentTable Is Me).ToList()
+                child.Settle(0)
+            Next
+        End Sub
+
+        ''' <summary>A current row that is gone or no longer shown gives way to the row shown at the index.</summary>
+        Friend Sub Settle(ByVal index As Integer)
+            If Position >= 0 Then Return
+            Dim r = RowAt(Math.Max(index, 0))
+            If r IsNot _current Then MoveTo(r)
+        End Sub
 
         Public ReadOnly Property Cols As ColCollection
             Get
@@ -381,8 +430,7 @@ Namespace Foxtable
             Dim r = _dataTable.BaseTable.NewRow()
             If ParentTable IsNot Nothing AndAlso ParentTable.Current IsNot Nothing Then r(ChildColumn) = ParentTable.Current(ParentColumn)
             _dataTable.BaseTable.Rows.Add(r)
-            Dim rows = Me.Rows
-            Position = rows.FindIndex(Function(x) x.BaseRow Is r)
+            MoveTo(r)
             Return Current
         End Function
 

@@ -120,13 +120,13 @@ Namespace Foxtable
                 End If
                 Dim t As New DataTable(w(1), w(2), Connections(w(2)).Query("SELECT * FROM [" & w(1) & "] WHERE 0"))
                 DataTables.Add(w(1), t)
-                Tables.Add(w(1), New Table(w(1), t))
                 If Fire("project|BeforeLoadOuterTable", Sub(a) a.DataTableName = w(1)).Cancel Then
                     Print("表 " & w(1) & ": 未加载")
                 Else
                     t.Load()
                     Print("表 " & w(1) & ": " & t.BaseTable.Rows.Count & " 行")
                 End If
+                Tables.Add(w(1), New Table(w(1), t))
             Next
             For Each w In lines
                 Select Case w(0)
@@ -134,11 +134,7 @@ Namespace Foxtable
                         Dim source = If(w(0) = "formtable", w(2), w(1).Split("."c)(1))
                         If Not DataTables.ContainsKey(source) Then Continue For
                         Tables.Add(w(1), New Table(w(1), DataTables(source)))
-                        If w(0) = "relation" Then
-                            Tables(w(1)).ParentTable = Tables(w(1).Split("."c)(0))
-                            Tables(w(1)).ParentColumn = w(2)
-                            Tables(w(1)).ChildColumn = w(3)
-                        End If
+                        If w(0) = "relation" Then Tables(w(1)).Relate(Tables(w(1).Split("."c)(0)), w(2), w(3))
                 End Select
             Next
             If File.Exists(ProjectPath & "layout.txt") Then
