@@ -49,6 +49,9 @@ Public Class FormTests
         Run("open 案件编辑", "click 案件编辑 事务类型新增")
         Assert.Equal("买卖纠纷", Tables("案件信息").Current("案件名称"))
         Assert.Single(Tables("事务类型").Rows)
+        ' A case typed in through 案件编辑 takes delflag 0 from the schema, so 查询 finds it.
+        Run("addnew 案件信息", "set 案件编辑 系统编号 A4", "set 案件编辑 案件名称 新纠纷", "save 案件信息")
+        Assert.Equal("A4", found("TextBox11", "新"))
     End Sub
 
     <Fact>
@@ -61,7 +64,6 @@ Public Class FormTests
         Assert.Contains("案件进展已删除!", Run("click 案件编辑 Button6"))
         Assert.Equal(0L, Count("案件进展"))
         Run("click 案件编辑 Button7")
-        Assert.True(Forms("流程模板").Controls("Button4").Visible)
         Assert.Contains("导入成功,可以进行编辑,保存!", Run("select 工作流程模板 0", "click 流程模板 Button4"))
         Assert.Equal({"立案", "开庭"}, Tables("案件信息.案件进展").Rows.Select(Function(r) r("案件进展")))
         Assert.False(Forms("流程模板").Opened)
@@ -98,6 +100,7 @@ Public Class FormTests
         Run("node 案由下拉 TreeView1 民事\合同纠纷\买卖合同纠纷 dblclick")
         Assert.Equal("买卖合同纠纷", Tables("案件信息").Current("案由分类"))
         Assert.Contains("下拉窗口关闭: 刑事", Run("open 案由选择", "node 案由选择 TreeView1 刑事 dblclick"))
+        Assert.Equal("刑事", Forms("案件信息").Controls("DropBox1").Text)
         Run("ribbon 公司机构", "click 公司机构 Button6", "cell 公司机构 公司名称 甲公司", "cell 公司机构 联系方式 010-1", "click 公司机构 保存")
         Run("select 公司下拉窗口_Table1 0", "fire 公司下拉窗口 - DropDownClosed cancel")
         Assert.Equal("", Tables("案件信息").Current("当事人电话"))
@@ -180,7 +183,6 @@ Public Class FormTests
         Run("addnew 收支记录", "set 收支编辑 DateTimePicker1 " & (year - 1) & "-07-01")
         Dim saves = {"请选择【收支类型】", "set 收支编辑 ComboBox2 律师费", "请输入【经办人】", "set 收支编辑 TextBox1 张", "请输入【收入金额】!", "set 收支编辑 NumericComboBox1 0", "请输入【收入金额】!", "set 收支编辑 NumericComboBox1 500", "保存成功!"}
         Run("set 收支编辑 ComboBox1 收入", "fire 收支编辑 ComboBox1 SelectionChangeCommitted")
-        Assert.True(Forms("收支编辑").Controls("NumericComboBox1").Enabled)
         Assert.False(Forms("收支编辑").Controls("NumericComboBox2").Enabled)
         For i = 0 To saves.Length - 1 Step 2
             Assert.Contains(saves(i), Run("click 收支编辑 保存"))

@@ -62,5 +62,10 @@ Public Class StatisticsTests
         Assert.Contains("系列 咨询(2.5小时) | 标签=35.71% | Y=150", out)
         Assert.Contains("1: 事务类型=咨询 | 2025年_2月_数量=1 | 2025年_2月_工作时长=1.5 | 2025年_5月_数量=1 | 2025年_5月_工作时长=1 | 合计_数量=2 | 合计_工作时长=2.5", out)
         Assert.Contains("3: 事务类型=合计 | 2025年_2月_数量=2 | 2025年_2月_工作时长=3.5 | 2025年_5月_数量=1 | 2025年_5月_工作时长=1 | 2025年_11月_数量=1 | 2025年_11月_工作时长=2.5 | 合计_数量=4 | 合计_工作时长=7", out)
+        ' Opened again for the other client, the form starts afresh: no hours before 统计, then one slice.
+        Run("close 顾问报表", "select 顾问单位 1", "click 顾问单位 顾问报表")
+        Assert.Equal("", Forms("顾问报表").Controls("Label4").Text)
+        Run("set 顾问报表 DateTimePicker1 2025-01-01", "set 顾问报表 DateTimePicker2 2025-12-31", "click 顾问报表 统计")
+        Assert.Single(CType(Forms("顾问报表").Controls("Chart2"), WinForm.Chart).SeriesList)
     End Sub
 End Class

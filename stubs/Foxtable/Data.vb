@@ -29,7 +29,6 @@ Namespace Foxtable
     Public Class DataCol
         Public Name As String
         Public Caption As String
-        Public DataType As Type
     End Class
 
     Public Class Col
@@ -96,7 +95,7 @@ Namespace Foxtable
 
         Private Function Read(ByVal c As System.Data.DataColumn) As Object
             If c Is Nothing Then Throw New ArgumentException("没有列")
-            Dim v = If(BaseRow.RowState = System.Data.DataRowState.Deleted, BaseRow(c, System.Data.DataRowVersion.Original), BaseRow(c))
+            Dim v = BaseRow(c)
             If IsDBNull(v) Then Return If(c.DataType Is GetType(String), "", Nothing)
             Return v
         End Function
@@ -104,14 +103,11 @@ Namespace Foxtable
         Private Sub Write(ByVal c As System.Data.DataColumn, ByVal value As Object)
             If c Is Nothing Then Throw New ArgumentException("没有列")
             If value Is Nothing OrElse (TypeOf value Is String AndAlso value = "" AndAlso c.DataType IsNot GetType(String)) Then value = DBNull.Value
-            Dim old = Read(c)
             BaseRow(c) = value
             Dim dc = DataTable.DataCols(c.ColumnName)
             Host.FireTableEvent(DataTable.Name, "DataColChanged", Nothing, Sub(e)
-                                                                          e.DataTable = DataTable
                                                                           e.DataRow = Me
                                                                           e.DataCol = dc
-                                                                          e.OldValue = old
                                                                           e.NewValue = Read(c)
                                                                       End Sub)
         End Sub
@@ -181,7 +177,7 @@ Namespace Foxtable
             Get
                 Dim l As New DataColCollection
                 For Each c As System.Data.DataColumn In BaseTable.Columns
-                    l.Add(New DataCol With {.Name = c.ColumnName, .Caption = c.Caption, .DataType = c.DataType})
+                    l.Add(New DataCol With {.Name = c.ColumnName, .Caption = c.Caption})
                 Next
                 Return l
             End Get
@@ -206,7 +202,7 @@ Namespace Foxtable
 
         ''' <summary>Runs a change of the rows; a table whose current row it removes moves to the row now at its place.</summary>
         Friend Sub Change(ByVal action As Action)
-            Dim shown = Tables.Values.Where(Function(t) t.DataTable Is Me).ToDictionary(Function(t) t, Function(t) t.Position)
+            Dim shown = Tables.Values.Where(Function(t) t.DataSource Is Me).ToDictionary(Function(t) t, Function(t) t.Position)
             action()
             For Each p In shown
                 p.Key.Settle(p.Value)
@@ -229,8 +225,8 @@ Namespace Foxtable
                         If BaseTable.Columns.Contains("_Identify") Then
                             Dim temporary = r("_Identify")
                             r("_Identify") = CInt(id)
-                            For Each child In Tables.Values.Where(Function(t) t.ParentColumn = "_Identify" AndAlso t.ParentTable.DataTable Is Me)
-                                For Each c In child.DataTable.BaseTable.Select("[" & child.ChildColumn & "] = " & CStr(temporary))
+                            For Each child In Tables.Values.Where(Function(t) t.ParentColumn = "_Identify" AndAlso t.ParentTable.DataSource Is Me)
+                                For Each c In child.DataSource.BaseTable.Select("[" & child.ChildColumn & "] = " & CStr(temporary))
                                     c(child.ChildColumn) = id
                                 Next
                             Next
@@ -325,12 +321,6 @@ Namespace Foxtable
             _current = RowAt(0)
         End Sub
 
-        Public ReadOnly Property DataTable As DataTable
-            Get
-                Return _dataTable
-            End Get
-        End Property
-
         Private ReadOnly Property View As System.Data.DataView
             Get
                 Dim f = _filter
@@ -354,10 +344,7 @@ Namespace Foxtable
             End Set
         End Property
 
-        Public Property Sort As String
-            Get
-                Return _view.Sort
-            End Get
+        Public WriteOnly Property Sort As String
             Set(ByVal value As String)
                 _view.Sort = value
             End Set
@@ -418,7 +405,7 @@ Namespace Foxtable
                 If _cols Is Nothing Then
                     _cols = New ColCollection
                     For Each c As System.Data.DataColumn In _dataTable.BaseTable.Columns
-                        If Not c.ColumnName.StartsWith("_") Then _cols.Add(New Col With {.Name = c.ColumnName, .Caption = c.Caption, .DataType = c.DataType, .Index = _cols.Count})
+                        If Not c.ColumnName.StartsWith("_") Then _cols.Add(New Col With {.Name = c.ColumnName, .Caption = c.Caption, .Index = _cols.Count})
                     Next
                 End If
                 Return _cols
@@ -616,10 +603,10 @@ Namespace Foxtable
         Private Shared Function TypeOfDeclared(ByVal declared As String) As Type
             declared = If(declared, "").ToUpperInvariant()
             If declared = "" Then Return GetType(Object)
-            If declared.Contains("BIT") OrElse declared.Contains("BOOL") OrElse declared.Contains("YESNO") Then Return GetType(Boolean)
-            If declared.Contains("INT") Then Return GetType(Integer)
-            If declared.Contains("DATE") OrElse declared.Contains("TIME") Then Return GetType(Date)
-            If declared.Contains("REAL") OrElse declared.Contains("DOUB") OrElse declared.Contains("FLOA") OrElse declared.Contains("MONEY") OrElse declared.Contains("NUM") OrElse declared.Contains("DEC") Then Return GetType(Double)
+            If declared = "BIT" Then Return GetType(Boolean)
+            If declared = "INTEGER" Then Return GetType(Integer)
+            If declared = "DATETIME" Then Return GetType(Date)
+            If declared = "REAL" Then Return GetType(Double)
             Return GetType(String)
         End Function
 
@@ -629,6 +616,16 @@ Namespace Foxtable
             If type Is GetType(Boolean) Then Return Convert.ToInt64(v) <> 0
             Return Convert.ChangeType(v, type, Globalization.CultureInfo.InvariantCulture)
         End Function
+
+        ''' <summary>Gives the columns of a table of this source the defaults of its schema, so that a new row takes them.</summary>
+        Friend Sub SetDefaults(ByVal table As DataTable)
+            For Each r As System.Data.DataRow In Query("PRAGMA table_info([" & table.Name & "])").Rows
+                If Not IsDBNull(r("dflt_value")) Then
+                    Dim c = table.BaseTable.Columns(CStr(r("name")))
+                    c.DefaultValue = ToColumn(CStr(r("dflt_value")).Trim("'"c), c.DataType)
+                End If
+            Next
+        End Sub
 
         Public Function GetTableNames() As List(Of String)
             Return Query("SELECT name FROM sqlite_master WHERE type IN ('table','view') AND name NOT LIKE 'sqlite%'").Rows.Cast(Of System.Data.DataRow).Select(Function(r) CStr(r(0))).ToList()

@@ -8,9 +8,13 @@ Namespace Foxtable
         Public Text As String
         Public ReadOnly Controls As New ControlCollection
         Private _opened As Boolean
-        Public DropDownBox As New WinForm.DropDownBox
+        Private ReadOnly _dropDownBox As New WinForm.DropDownBox
+        ''' <summary>The form and control of the box this form drops down from, as design.txt's dropdown line gives them.</summary>
+        Friend DropDownFrom As String()
         Public DropTable As Table
         Friend ReadOnly Trees As New List(Of String())
+        ''' <summary>design.txt's control lines of this form: "control FORM TYPE NAME[=TABLE:COLUMN] …".</summary>
+        Friend ReadOnly Design As New List(Of String())
 
         Public Sub New(ByVal name As String)
             Me.Name = name
@@ -22,6 +26,26 @@ Namespace Foxtable
                 Return _opened
             End Get
         End Property
+
+        ''' <summary>The box this form drops down from, else a box of its own.</summary>
+        Public ReadOnly Property DropDownBox As WinForm.DropDownBox
+            Get
+                Return If(DropDownFrom Is Nothing, _dropDownBox, CType(Forms(DropDownFrom(0)).Controls(DropDownFrom(1)), WinForm.DropDownBox))
+            End Get
+        End Property
+
+        ''' <summary>Makes the controls afresh, as design.txt gives them.</summary>
+        Friend Sub MakeControls()
+            Controls.Clear()
+            For Each w In Design
+                For Each n In w.Skip(3)
+                    Dim c = CType(Activator.CreateInstance(GetType(WinForm.Control).Assembly.GetType("Foxtable.WinForm." & w(2), True)), WinForm.Control)
+                    c.Name = n.Split("="c)(0)
+                    If n.Contains("=") Then c.Binding = n.Split("="c)(1).Split(":"c)
+                    Controls.Add(c.Name, c)
+                Next
+            Next
+        End Sub
 
         ''' <summary>BeforeActive may cancel; then Load, AfterLoad and Activated run.</summary>
         Public Sub Open(Optional ByVal x As Integer = 0, Optional ByVal y As Integer = 0)
@@ -43,11 +67,12 @@ Namespace Foxtable
             Next
         End Sub
 
+        ''' <summary>Closes the form; opened again, it starts with its controls as design.txt makes them.</summary>
         Public Sub Close()
             If Not Opened Then Return
             _opened = False
             Host.Print("关闭窗口 " & Name)
-            Host.FireFormEvent(Me, "-", "AfterClose")
+            MakeControls()
         End Sub
     End Class
 
@@ -103,10 +128,7 @@ Namespace Foxtable.WinForm
             End Set
         End Property
 
-        Public Property SelectedIndex As Integer
-            Get
-                Return Array.IndexOf(ComboList.Split("|"c), Text)
-            End Get
+        Public WriteOnly Property SelectedIndex As Integer
             Set(ByVal i As Integer)
                 Value = ComboList.Split("|"c)(i)
             End Set

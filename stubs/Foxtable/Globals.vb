@@ -11,13 +11,11 @@ Namespace Foxtable
         Public Table As Table
         Public Row As Row
         Public Col As Col
-        Public DataTable As DataTable
         Public DataRow As DataRow
         Public DataCol As DataCol
         Public Node As WinForm.TreeNode
-        Public Sender As Object
         Public Cancel, Selected As Boolean
-        Public NewValue, OldValue As Object
+        Public NewValue As Object
         Public Style, Name, ConnectionString, ProjectPath, DataTableName, SubFolder As String
     End Class
 

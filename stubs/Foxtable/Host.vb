@@ -90,19 +90,13 @@ Namespace Foxtable
                     Case "function" : Functions(w(1)) = Method(w(2), w(3))
                     Case "global" : GlobalCode = Part(w(1))
                     Case "form" : Forms.Add(w(1), New Form(w(1)))
-                    Case "control"
-                        For Each n In w.Skip(3)
-                            Dim c = CType(Activator.CreateInstance(GetType(WinForm.Control).Assembly.GetType("Foxtable.WinForm." & w(2), True)), WinForm.Control)
-                            c.Name = n.Split("="c)(0)
-                            If n.Contains("=") Then c.Binding = n.Split("="c)(1).Split(":"c)
-                            Forms(w(1)).Controls.Add(c.Name, c)
-                        Next
+                    Case "control" : Forms(w(1)).Design.Add(w)
                     Case "tree" : Forms(w(1)).Trees.Add(w.Skip(2).ToArray())
+                    Case "dropdown" : Forms(w(1)).DropDownFrom = w(2).Split("."c)
                 End Select
-                If w(0) = "on" AndAlso w(1).StartsWith("form:") AndAlso w(1).Contains(".") Then
-                    Dim fc = w(1).Substring(5).Split("."c)
-                    If Not Forms(fc(0)).Controls.ContainsKey(fc(1)) Then Forms(fc(0)).Controls.Add(fc(1), New WinForm.Control With {.Name = fc(1)})
-                End If
+            Next
+            For Each f In Forms.Values
+                f.MakeControls()
             Next
             For Each w In lines.Where(Function(x) x(0) = "source")
                 Dim e = Fire("project|BeforeConnectOuterDataSource", Sub(a)
@@ -119,6 +113,7 @@ Namespace Foxtable
                     Continue For
                 End If
                 Dim t As New DataTable(w(1), w(2), Connections(w(2)).Query("SELECT * FROM [" & w(1) & "] WHERE 0"))
+                Connections(w(2)).SetDefaults(t)
                 DataTables.Add(w(1), t)
                 If Fire("project|BeforeLoadOuterTable", Sub(a) a.DataTableName = w(1)).Cancel Then
                     Print("表 " & w(1) & ": 未加载")
@@ -186,7 +181,6 @@ Namespace Foxtable
         Friend Shared Function FireFormEvent(ByVal form As Form, ByVal control As String, ByVal eventName As String, Optional ByVal fill As Action(Of HostEventArgs) = Nothing) As HostEventArgs
             Return Fire("form:" & form.Name & If(control = "-", "", "." & control) & "|" & eventName, Sub(e)
                                                                                                           e.Form = form
-                                                                                                          If control <> "-" Then e.Sender = form.Controls(control)
                                                                                                           If fill IsNot Nothing Then fill(e)
                                                                                                       End Sub)
         End Function

@@ -242,8 +242,8 @@ Namespace Foxtable.WinForm
             End Set
         End Property
 
-        Friend Function Text(ByVal source As String, ByVal length As Integer) As String
-            Dim values = If(DataField > "", Tables(source).Rows.Select(Function(r) r(DataField)), Enumerable.Range(0, length).Select(Function(i) Item(i)))
+        Friend Function Text(ByVal source As Table, ByVal length As Integer) As String
+            Dim values = If(DataField > "", source.Rows.Select(Function(r) r(DataField)), Enumerable.Range(0, length).Select(Function(i) Item(i)))
             Return String.Join(",", values.Select(Function(v) Convert.ToString(v, Globalization.CultureInfo.InvariantCulture)))
         End Function
     End Class
@@ -277,14 +277,22 @@ Namespace Foxtable.WinForm
         Public VisualEffect, LegendVisible As Boolean
         Public ChartType As ChartTypeEnum
         Public LegendCompass As CompassEnum
-        Public DataSource, HeaderText As String
+        Public HeaderText As String
+        Private _source As Table
+
+        ''' <summary>The name of a table: the chart keeps the table that has the name when it is set.</summary>
+        Public WriteOnly Property DataSource As String
+            Set(ByVal value As String)
+                _source = Tables(value)
+            End Set
+        End Property
 
         ''' <summary>"[type] header", then a line per series: its text, label, and X (when it has any) and Y values.</summary>
         Public Overrides Function Describe() As String
             Dim lines As New List(Of String) From {("[" & ChartType.ToString() & "] " & HeaderText).TrimEnd()}
             For Each s In SeriesList
-                Dim x = s.X.Text(DataSource, s.Length)
-                lines.Add("系列 " & s.Text & " | 标签=" & s.DataLabelText & If(x.Trim(","c) > "", " | X=" & x, "") & " | Y=" & s.Y.Text(DataSource, s.Length))
+                Dim x = s.X.Text(_source, s.Length)
+                lines.Add("系列 " & s.Text & " | 标签=" & s.DataLabelText & If(x.Trim(","c) > "", " | X=" & x, "") & " | Y=" & s.Y.Text(_source, s.Length))
             Next
             Return String.Join(Environment.NewLine, lines)
         End Function
