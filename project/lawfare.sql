@@ -2,23 +2,23 @@
 CREATE TABLE [案件信息] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [系统编号] TEXT, [案件名称] TEXT, [案号] TEXT, [案件类型] TEXT, [案由分类] TEXT, [当事人] TEXT, [当事人电话] TEXT, [对方当事人] TEXT, [主办律师] TEXT, [受理机关] TEXT, [受理日期] DATETIME, [立案时间] DATETIME, [标的额] REAL, [代理费] REAL, [扣除税费] REAL, [代理阶段] TEXT, [扩展1] TEXT, [附件] TEXT, [创建时间] DATETIME, [delflag] BIT DEFAULT 0, [书记员] TEXT, [联系电话] TEXT, [案件简介] TEXT, [处理方案] TEXT, [二审案号] TEXT, [二审立案时间] DATETIME, [二审法官] TEXT, [二审法官电话] TEXT, [二审开庭时间] DATETIME, [二审开庭地点] TEXT, [二审诉讼请求] TEXT, [二审结果] TEXT, [执行案号] TEXT, [执行立案时间] DATETIME, [执行法官] TEXT, [执行法官电话] TEXT, [执行终结时间] DATETIME, [执行恢复时间] DATETIME, [执行情况] TEXT);
 CREATE TABLE [案件进展] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [案件编号] TEXT, [案件进展] TEXT, [日期] DATETIME, [待办] BIT DEFAULT 0, [完成] BIT DEFAULT 0);
 CREATE TABLE [对方当事人] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [公司名称] TEXT, [法人名称] TEXT, [个人名称] TEXT, [联系方式] TEXT, [委托代理人] TEXT, [联系电话] TEXT, [案件编号] TEXT);
-CREATE TABLE [保全信息] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [案件编号] TEXT, [保全类型] TEXT, [保全内容] TEXT, [保全日期] DATETIME);
+CREATE TABLE [保全信息] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [案件编号] TEXT, [保全类型] TEXT, [保全内容] TEXT);
 CREATE TABLE [案例法规库] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [案件编号] TEXT, [主题] TEXT, [类型] TEXT, [分类] TEXT, [关键词1] TEXT, [关键词2] TEXT, [关键词3] TEXT, [附件] TEXT, [delflag] BIT DEFAULT 0);
 CREATE TABLE [收支记录] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [发生日期] DATETIME, [收支类型] TEXT, [收支方向] TEXT, [收入金额] REAL, [支出金额] REAL, [经办人] TEXT, [案件编号] TEXT);
-CREATE TABLE [发票记录] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [发票日期] DATETIME, [发票号] TEXT, [收票人] TEXT, [发票金额] REAL, [案件编号] TEXT);
+CREATE TABLE [发票记录] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [发票日期] DATETIME, [发票号] TEXT, [收票人] TEXT, [案件编号] TEXT);
 CREATE TABLE [收支类型] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [类型名称] TEXT);
 CREATE TABLE [咨询记录] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [咨询时间] DATETIME, [当事人] TEXT, [接待律师] TEXT, [咨询事项] TEXT);
 CREATE TABLE [律师信息] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [姓名] TEXT, [电话1] TEXT, [邮箱] TEXT, [所属律所] TEXT);
-CREATE TABLE [律所] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [律所名称] TEXT, [地址] TEXT, [电话] TEXT);
+CREATE TABLE [律所] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [律所名称] TEXT);
 CREATE TABLE [顾问单位] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [单位编码] TEXT, [单位名称] TEXT, [顾问费] REAL, [创建时间] DATETIME);
 CREATE TABLE [工作记录] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [单位ID] TEXT, [开始时间] DATETIME, [结束时间] DATETIME, [工作时长] REAL, [收费金额] REAL, [事务类型] TEXT, [业务类型] TEXT, [主办律师] TEXT, [工作内容] TEXT);
-CREATE TABLE [顾问合同] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [单位ID] TEXT, [合同名称] TEXT, [开始日期] DATETIME, [结束日期] DATETIME, [合同金额] REAL);
+CREATE TABLE [顾问合同] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [单位ID] TEXT, [合同名称] TEXT);
 CREATE TABLE [事务类型] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [类型名称] TEXT);
 CREATE TABLE [业务类型] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [业务名称] TEXT);
-CREATE TABLE [合同信息] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [系统编码] TEXT, [合同名称] TEXT, [合同类型] TEXT, [创建时间] DATETIME);
+CREATE TABLE [合同信息] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [系统编码] TEXT, [合同名称] TEXT, [创建时间] DATETIME);
 CREATE TABLE [合同类型] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [类型名称] TEXT);
 CREATE TABLE [合同模板] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [模板名称] TEXT, [版本号] TEXT);
-CREATE TABLE [法律培训] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [培训名称] TEXT, [培训类型] TEXT, [培训日期] DATETIME);
+CREATE TABLE [法律培训] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [培训名称] TEXT, [培训类型] TEXT);
 CREATE TABLE [版权信息] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [作品名称] TEXT, [作者] TEXT, [著作权人] TEXT);
 CREATE TABLE [专利信息] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [专利名称] TEXT, [专利类型] TEXT, [发明人] TEXT);
 CREATE TABLE [商标信息] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [商标名称] TEXT, [商标分类] TEXT);
@@ -31,7 +31,7 @@ CREATE TABLE [工作流程模板] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT
 CREATE TABLE [模板明细] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [模板ID] INTEGER, [流程节点] TEXT, [顺序] TEXT);
 CREATE TABLE [案由分类] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [一级] TEXT, [二级] TEXT, [三级] TEXT, [四级] TEXT);
 CREATE TABLE [法规库分类] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [上级] TEXT, [名称] TEXT);
-CREATE TABLE [提醒] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [内容] TEXT, [日期] DATETIME);
+CREATE TABLE [提醒] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [内容] TEXT);
 CREATE TABLE [用户] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [用户名] TEXT, [密码] TEXT, [email] TEXT, [cid] TEXT, [reg] BIT DEFAULT 0, [rtype] TEXT, [rcode] TEXT, [uid] TEXT);
 CREATE TABLE [Users] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [Name] TEXT, [Group] TEXT, [Password] TEXT);
 CREATE TABLE [groups] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [gname] TEXT, [qx] TEXT);
@@ -45,7 +45,7 @@ CREATE VIEW [扣押信息] AS SELECT * FROM [保全信息] WHERE [保全类型] 
 CREATE VIEW [查封信息] AS SELECT * FROM [保全信息] WHERE [保全类型] = '查封';
 -- Seed rows.
 INSERT INTO [用户] ([用户名], [密码], [email], [cid], [reg], [rtype], [rcode], [uid]) VALUES ('admin', '', '', '', 0, '', '', '');
-INSERT INTO [律所] ([律所名称], [地址], [电话]) VALUES ('示例律师事务所', '', '');
+INSERT INTO [律所] ([律所名称]) VALUES ('示例律师事务所');
 INSERT INTO [groups] ([gname], [qx]) VALUES ('管理员', ''), ('普通用户', '案件管理|案件信息,合同管理|合同信息');
 INSERT INTO [Users] ([Name], [Group], [Password]) VALUES ('admin', '管理员', '');
 INSERT INTO [menu] ([groups], [mname]) VALUES ('案件管理', '案件信息'), ('案件管理', '案件统计'), ('案件管理', '案例法规'), ('合同管理', '合同信息'), ('合同管理', '合同模板'), ('系统管理', '用户管理'), ('系统管理', '分组管理');

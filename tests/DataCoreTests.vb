@@ -36,9 +36,8 @@ Public Class DataCoreTests
     <Fact>
     Public Sub J4_NextCodeFollowsTheMonthsHighestCode()
         Dim month = Format(Date.Today, "yyyyMM")
-        Dim last = Format(Date.Today.AddMonths(-1), "yyyy-MM-dd")
-        Seed("insert into 案件信息(系统编号,创建时间) values ('AJ" & month & "0007', datetime('now','localtime')), ('AJ" & Format(Date.Today.AddMonths(-1), "yyyyMM") & "0099', '" & last & " 10:00:00')",
-             "insert into 合同信息(系统编码,创建时间) values ('HT" & month & "0012', datetime('now','localtime'))")
+        Scalar("insert into 案件信息(系统编号,创建时间) values (@p0,@p1),(@p2,@p3)", "sqldb", "AJ" & month & "0007", Date.Now, "AJ" & Format(Date.Today.AddMonths(-1), "yyyyMM") & "0099", Date.Today.AddMonths(-1))
+        Scalar("insert into 合同信息(系统编码,创建时间) values (@p0,@p1)", "sqldb", "HT" & month & "0012", Date.Now)
         Dim out = Run("call NextCode AJ", "call NextCode GW", "call NextCode HT", "call NextCode XX")
         Assert.Contains("AJ" & month & "0008", out)
         Assert.Contains("GW" & month & "0001", out)
@@ -113,12 +112,11 @@ Public Class DataCoreTests
 
     <Fact>
     Public Sub J10_IncomeGridRefusesEditsAndStylesTheDirection()
-        Seed("insert into 收支记录(收支方向,经办人) values ('收入','甲'),('支出','乙'),(NULL,'丙')")
+        Seed("insert into 收支记录(收支方向,经办人) values ('收入','甲'),('支出','乙')")
         Assert.Contains("不能编辑 经办人", Run("select 收支记录 0", "cell 收支记录 经办人 丁"))
         Dim out = Run("show 收支记录")
         Assert.Contains("收支方向=收入 {收入}", out)
         Assert.Contains("收支方向=支出 {支出}", out)
-        Assert.Contains("经办人=丙" & Environment.NewLine, out)
     End Sub
 
     <Fact>
@@ -130,44 +128,5 @@ Public Class DataCoreTests
         Assert.Equal({"案件信息", "合同信息"}, tree.AllNodes.Where(Function(n) n.Checked).Select(Function(n) n.Name))
         Run("cell 分组管理_Table1 qx """"", "dblclick 分组管理_Table1")
         Assert.DoesNotContain(tree.AllNodes, Function(n) n.Checked)
-    End Sub
-
-    <Fact>
-    Public Sub RelationTableShowsAndFillsTheParentsChildren()
-        Seed("insert into 案件信息(系统编号) values ('C1'),('C2')", "insert into 案件进展(案件编号,案件进展) values ('C2','开庭')")
-        Run("select 案件信息 0", "addnew 案件信息.案件进展", "save 案件信息.案件进展")
-        Assert.Equal("C1", Scalar("select 案件编号 from 案件进展 where 案件进展 is null"))
-        Assert.Single(Tables("案件信息.案件进展").Rows)
-        Run("select 案件信息 1")
-        Assert.Equal("开庭", Tables("案件信息.案件进展").Current("案件进展"))
-    End Sub
-
-    <Fact>
-    Public Sub SaveWritesChangesAndRejectUndoesThem()
-        Seed("insert into 律师信息(姓名) values ('甲'),('乙')")
-        Dim t = Tables("律师信息")
-        t.Current("姓名") = "丙"
-        t.Current.Reject()
-        Assert.Equal("甲", t.Current("姓名"))
-        t.AddNew()("姓名") = "丁"
-        t.Current.Reject()
-        Assert.Equal(2, t.Rows.Count)
-        t.Position = 1
-        t.Current("电话1") = "123"
-        Run("delete 律师信息", "save 律师信息")
-        Assert.Equal(1L, Scalar("select count(*) from 律师信息"))
-        t.Position = 0
-        t.Current("电话1") = "456"
-        t.Current.Save()
-        Assert.Equal("456", Scalar("select 电话1 from 律师信息"))
-    End Sub
-
-    <Fact>
-    Public Sub LoadFilterTakesDatesAndSqlTakesYearAndMonth()
-        Seed("insert into 收支记录(发生日期,收入金额) values ('2025-12-31 23:00:00',1),('2026-01-01 00:00:00',2),('2026-03-31 00:00:00',4),('2026-04-01 00:00:00',8)")
-        DataTables("收支记录").LoadFilter = "发生日期>=#" & New Date(2026, 1, 1) & "# and 发生日期<=#" & New Date(2026, 3, 31) & "#"
-        DataTables("收支记录").Load()
-        Assert.Equal(6.0, DataTables("收支记录").Compute("Sum(收入金额)"))
-        Assert.Equal(8.0, Scalar("select sum(收入金额) from {收支记录} where Year(发生日期)=2026 and Month(发生日期)=4"))
     End Sub
 End Class

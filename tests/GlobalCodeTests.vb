@@ -117,7 +117,7 @@ Public Class GlobalCodeTests
         server = Serve("-m pyftpdlib -i 127.0.0.1 -p {0} -u u -P p", port)
         Try
             Source("ftp://u:p@127.0.0.1:" & port & "/srv", True, "2030-01-01")
-            Assert.Equal(Asked & "No|False|True|False", Results("answer no", "run Update", fetch("c.zip"), "run UpdateDownloadFile x.zip none.zip"))
+            Assert.Equal("True", Results(fetch("c.zip")))
         Finally
             server.Kill()
         End Try

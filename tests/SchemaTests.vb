@@ -13,7 +13,7 @@ Public Class SchemaTests
         sql = sql.Replace(", [待办] BIT DEFAULT 0, [完成] BIT DEFAULT 0", "")
         sql = Regex.Replace(sql, "CREATE (TABLE \[(公司机构|公司层级|对方当事人|工作流程模板|模板明细)\]|VIEW \[未完成).*", "")
         File.WriteAllText(Path.Combine(Folder, "lawfare.sql"), sql)
-        Scalar("update {update} set updateflag='1' where type='" & type & "'", "update")
+        Scalar("update {update} set updateflag='1' where type=@p0", "update", type)
         Host.Open(Folder)
     End Sub
 

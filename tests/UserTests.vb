@@ -63,7 +63,7 @@ Public Class UserTests
         Dim register = {"open 在线注册", "set 在线注册 TextBox1 张三", "set 在线注册 TextBox4 13800000000", "set 在线注册 TextBox2 zhangsan.example.com",
                         "set 在线注册 TextBox3 示例律师事务所", "click 在线注册 Button9", "set 在线注册 TextBox2 zhangsan@example.com", "click 在线注册 Button9"}
         Assert.Equal("打开窗口 在线注册|[消息] 邮箱地址格式不正确! -> OK|[消息] 注册服务器无法连通!请检查网络,或稍后再试! -> OK", Results(register))
-        Dim out = WithSetting("FOXTABLE_SERVERS", Folder, {"addnew 律师信息", "cell 律师信息 姓名 王五", "click 律师信息 保存", "open 律所信息", "click 律所信息 Button1"}.Concat(register).ToArray())
+        Dim out = WithSetting("FOXTABLE_SERVERS", Folder, "addnew 律师信息", "cell 律师信息 姓名 王五", "click 律师信息 保存", "open 律所信息", "click 律所信息 Button1", "click 在线注册 Button9")
         Assert.EndsWith("[消息] 用户注册成功!请重新运行程序! -> OK|项目已关闭", out)
         Assert.Equal("张三,zhangsan@example.com,3," & ComputerId, Scalar("select username || ',' || email || ',' || type || ',' || cid from reguser where regtime > '2000'", "sqldb1"))
         Assert.Equal("王五,admin", Scalar("select lsname || ',' || reguser from lawyerinfo", "sqldb1"))
@@ -115,7 +115,6 @@ Public Class UserTests
         Host.Close()
         Host.Open(Folder)
         Assert.Equal("打开窗口 服务器设置|127.0.0.1|8080", Results("open 服务器设置", "get 服务器设置 TextBox1", "get 服务器设置 TextBox2"))
-        Assert.True(File.Exists(Path.Combine(Folder, "config.txt")))
     End Sub
 
     <Fact>

@@ -31,20 +31,13 @@ Namespace Foxtable
             Dim t = f.GetType()
             If t.Name = "MessageBoxForm" Then
                 Dim r As DialogResult
-                If Not [Enum].TryParse(a, True, r) Then
-                    Select Case CType(t.GetField("msgbox_buttons", Hidden).GetValue(f), MessageBoxButtons)
-                        Case MessageBoxButtons.YesNo, MessageBoxButtons.YesNoCancel : r = DialogResult.Yes
-                        Case MessageBoxButtons.AbortRetryIgnore : r = DialogResult.Abort
-                        Case MessageBoxButtons.RetryCancel : r = DialogResult.Retry
-                        Case Else : r = DialogResult.OK
-                    End Select
-                End If
+                If Not [Enum].TryParse(a, True, r) Then r = If(CType(t.GetField("msgbox_buttons", Hidden).GetValue(f), MessageBoxButtons) = MessageBoxButtons.YesNo, DialogResult.Yes, DialogResult.OK)
                 Host.Print("[消息] " & CStr(t.GetField("msgbox_text", Hidden).GetValue(f)) & " -> " & r.ToString())
                 f.DialogResult = r
                 Return
             End If
             Dim ok = a > "" AndAlso Not a.Equals("cancel", StringComparison.OrdinalIgnoreCase)
-            Dim dialog = If(t.Name = "DialogForm", t.GetField("owner", Hidden).GetValue(f), Nothing)
+            Dim dialog = t.GetField("owner", Hidden).GetValue(f)
             If TypeOf dialog Is FileDialog Then
                 Dim fd = CType(dialog, FileDialog)
                 Host.Print("[" & dialog.GetType().Name & "] " & fd.Filter & " -> " & If(ok, a, "Cancel"))
@@ -52,12 +45,9 @@ Namespace Foxtable
                     fd.FileName = a
                     GetType(FileDialog).GetField("disable_form_closed_event", Hidden).SetValue(fd, True)
                 End If
-            ElseIf TypeOf dialog Is FolderBrowserDialog Then
+            Else
                 Host.Print("[FolderBrowserDialog] " & CType(dialog, FolderBrowserDialog).Description & " -> " & If(ok, a, "Cancel"))
                 If ok Then CType(dialog, FolderBrowserDialog).SelectedPath = a
-            Else
-                Host.Print("[" & f.Text & "] -> Cancel")
-                ok = False
             End If
             f.DialogResult = If(ok, DialogResult.OK, DialogResult.Cancel)
         End Sub

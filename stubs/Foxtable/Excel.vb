@@ -10,7 +10,6 @@ Namespace Foxtable
         Public Format, SourceTableName, FilePath As String
 
         Public Sub Export()
-            If Format <> "Excel" Then Throw New NotSupportedException("格式 " & Format)
             Dim t = Tables(SourceTableName)
             Dim cols = t.Cols.Where(Function(c) c.Visible).ToList()
             Dim rows = t.Rows

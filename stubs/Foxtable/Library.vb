@@ -61,7 +61,6 @@ Namespace Foxtable
         End Function
 
         Public Function Download(ByVal remote As String, ByVal local As String, ByVal overwrite As Boolean) As Boolean
-            If Not overwrite AndAlso File.Exists(local) Then Return False
             Using response = Request(remote, WebRequestMethods.Ftp.DownloadFile).GetResponse(), s = response.GetResponseStream(), f = File.Create(local)
                 s.CopyTo(f)
             End Using

@@ -5,9 +5,7 @@ Namespace ShareLibriay
 
     Public Class Network
         Public Shared Sub DownloadFile(ByVal url As String, ByVal target As String, ByVal user As String, ByVal password As String, ByVal showProgress As Boolean, ByVal timeout As Integer, ByVal overwrite As Boolean)
-            If Not overwrite AndAlso File.Exists(target) Then Return
             Using client As New TimedWebClient With {.Timeout = timeout}
-                If user > "" Then client.Credentials = New Net.NetworkCredential(user, password)
                 client.DownloadFile(url.Replace("\", "/"), target)
             End Using
         End Sub
