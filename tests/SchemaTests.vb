@@ -24,11 +24,13 @@ Public Class SchemaTests
     <Fact>
     Public Sub J50_UpdatetableAddsTheMissingColumnsAndTables()
         OpenOlder("update")
+        Scalar("update {update} set updateflag='1' where type='add'", "update")
         Assert.DoesNotContain("书记员", Columns("案件信息"))
         Dim out = Run("call updatetable")
         Assert.Contains("更新完成,请重启软件!", out)
         Assert.True(Host.Closed)
         Assert.Equal("0", Scalar("select updateflag from {update} where type='update'", "update"))
+        Assert.Equal("1", Scalar("select updateflag from {update} where type='add'", "update"))
         Assert.Contains("执行情况", Columns("案件信息"))
         Assert.Contains("书记员", Columns("案件信息"))
         Assert.Equal({"_Identify", "案件编号", "案件进展", "日期", "待办", "完成"}, Columns("案件进展"))
@@ -41,7 +43,10 @@ Public Class SchemaTests
 
     <Fact>
     Public Sub J50_SecondUpgradeAddsTheWorkflowTablesToLawfare()
+        ' The 'add' row first: updatetable reads the 'update' row, whichever comes first.
+        Scalar("update {update} set type=case type when 'add' then 'update' else 'add' end", "update")
         OpenOlder("add")
+        Assert.DoesNotContain("更新完成", Run("call updatetable"))
         Assert.Contains("项目已关闭", Run("call updatetable2"))
         Assert.Equal("0", Scalar("select updateflag from {update} where type='add'", "update"))
         Assert.Equal({"_Identify", "模板名称", "说明"}, Columns("工作流程模板"))

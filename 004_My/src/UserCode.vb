@@ -19,7 +19,7 @@ Public Module UserCode
 		'EXE数据库更新代码
 		Dim command3 As New SQLCommand
 		command3.ConnectionName = "update"
-		command3.CommandText = "select updateflag from {update}"
+		command3.CommandText = "select updateflag from {update} where type='update'"
 		Dim updateflag As String = command3.ExecuteScalar()
 
 		If updateflag = "1" Then
@@ -126,7 +126,7 @@ Public Module UserCode
 
 			' The flag is reset only after every schema change has succeeded. An exception before
 			' this point leaves it at "1", so the upgrade runs again on the next start.
-			command3.CommandText = "update {update} set updateflag='0'"
+			command3.CommandText = "update {update} set updateflag='0' where type='update'"
 			command3.ExecuteNonQuery()
 			MessageBox.Show("更新完成,请重启软件!")
 			' Exits so that the changed tables are loaded fresh when the program is restarted.
