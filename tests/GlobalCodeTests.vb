@@ -22,7 +22,7 @@ Public Class GlobalCodeTests
 
     <Fact>
     Public Sub J53_IdCardGivesBirthdaySexAndChecksum()
-        Assert.Equal("True|False|女|1949-12-31|男|1949-12-31", Results("run ValidPIN 11010519491231002X", "run ValidPIN 110105194912310021",
+        Assert.Equal("True|False|False|女|1949-12-31|男|1949-12-31", Results("run ValidPIN 11010519491231002X", "run ValidPIN 110105194912310021", "run ValidPIN 1101051949123100AX",
             "run ReadSex 11010519491231002X", "run ReadBirthDay 11010519491231002X", "run ReadSex 110105491231001", "run ReadBirthDay 110105491231001"))
     End Sub
 

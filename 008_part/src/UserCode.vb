@@ -199,7 +199,7 @@ Public Module UserCode
         Return IIf((Integer.Parse(Right(strNo, 1)) Mod 2) = 0, "女", "男").ToString
       End If
     ElseIf Len(strNo) = 18 Then '18位身份证号码
-      If IsDate(Mid(strNo, 7, 4) & "-" & Mid(strNo, 11, 2) & "-" & Mid(strNo, 13, 2)) Then
+      If IsDate(Mid(strNo, 7, 4) & "-" & Mid(strNo, 11, 2) & "-" & Mid(strNo, 13, 2)) AndAlso IsNumeric(Mid(strNo, 17, 1)) Then
         Return IIf((Integer.Parse(Mid(strNo, 17, 1)) Mod 2) = 0, "女", "男").ToString
       End If
     End If
@@ -224,6 +224,7 @@ Public Module UserCode
     Dim Sum As Integer
     For i = 0 To 16
       Num = Pin.Chars(i)
+      If Not IsNumeric(Num) Then Return False
       Sum = Sum + CInt(Num) * Wi(i)
     Next
 
@@ -444,6 +445,7 @@ Public Module UserCode
         If j = 1 Then
           f4v = ConvertThousand(su) & ""
         Else
+          d4v = ""
           If strnum > 0 Then
             d4v = ConvertThousand(su) & th(j - 2)
           End If
@@ -581,6 +583,7 @@ Public Module UserCode
     Temp(3) = " Million "
     Temp(4) = " Billion "
     Temp(5) = " Trillion "
+    Temp(6) = " Quadrillion "
     If MyNumber.Length > 16 Then
       MessageBox.Show("EUNumber不能转换超过16个有效数字的整数！", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
       Return ""
@@ -764,6 +767,7 @@ Public Module UserCode
 
   Public Function DecToBin(ByVal Dec As Long) As String
     Dim result As String = ""
+    If Dec <= 0 Then Return Convert.ToString(Dec, 2)
     While Dec > 0
       result = Dec Mod 2 & result
       Dec = Dec \ 2
@@ -795,7 +799,7 @@ Public Module UserCode
 #End Region
 
 #Region "将指定数值转换为大小写中文（中文简码）"
-  Public Function CUNUM(ByVal val As Integer) As String
+  Public Function CUNUM(ByVal val As Long) As String
     Dim num As String = val.ToString
     Dim result As String = ""
     Dim Numbers As String = "零壹贰叁肆伍陆柒捌玖拾"
@@ -999,6 +1003,7 @@ Public Module UserCode
   Public Function UpdateDownloadFile(ByVal strDownLoadPath As String, ByVal strFileName As String) As Boolean
     '从网络上下载
     If OO_00oOO.RemoteUpdate Then
+      Dim FTP As FTPClient = Nothing
       Try
         If OO_00oOO.UpdatePath.Contains("ftp:") Then
           Dim str_UserName As String = ""
@@ -1014,7 +1019,7 @@ Public Module UserCode
           str_Host = str.Substring(0, str.IndexOf("/")) '主机:端口
           str = str.Substring(str_Host.Length) '路径
           str_Path = str
-          Dim FTP As New FTPClient
+          FTP = New FTPClient
           FTP.Timeout = 20000
           FTP.Host = str_Host
           FTP.Account = str_UserName
@@ -1035,6 +1040,7 @@ Public Module UserCode
         End If
         Return True
       Catch ex As Exception
+        If FTP IsNot Nothing Then FTP.Close()
         Return False
       End Try
     Else '从局域网中下载
