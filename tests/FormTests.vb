@@ -323,7 +323,7 @@ Public Class FormTests
     End Sub
     <Fact>
     Public Sub J28_CaseLawLibraryTreeSearchAndCategories()
-        Seed("insert into 案例法规库(主题,类型,分类,关键词1) values ('买卖','案例','民法典','合同'),('设立','法规','公司法','股东'),('租赁','法规','民法典','房屋')")
+        Seed("insert into 案例法规库(主题,类型,分类,关键词1,delflag) values ('买卖','案例','民法典','合同',0),('设立','法规','公司法','股东',0),('租赁','法规','民法典','房屋',0),('旧','案例','刑法','合同',1)")
         Run("ribbon 案例法规")
         Assert.Equal("显示所有行", CType(Forms("案例法规").Controls("TreeView1"), WinForm.TreeView).Nodes(0).Text)
         Assert.Empty(Tables("案例法规库").Rows)
@@ -331,6 +331,8 @@ Public Class FormTests
         Assert.Equal({"买卖", "租赁"}, Tables("案例法规库").Rows.Select(Function(r) r("主题")))
         Run("set 案例法规 TextBox1 合同", "fire 案例法规 TextBox1 TextChanged")
         Assert.Equal("买卖", Tables("案例法规库").Rows.Single()("主题"))
+        Run("set 案例法规 ComboBox1 法规", "fire 案例法规 TextBox1 TextChanged")
+        Assert.Empty(Tables("案例法规库").Rows)
         Run("set 案例法规 TextBox1 """"", "set 案例法规 ComboBox1 法规", "fire 案例法规 TextBox1 TextChanged")
         Assert.Equal(2, Tables("案例法规库").Rows.Count)
         Run("select 案例法规库 0", "open 分类下拉", "node 分类下拉 TreeView1 法律\民法典 dblclick")

@@ -18,10 +18,14 @@ Public Class StatisticsTests
         Cases(Date.Today.Year)
         Run("open 业绩统计")
         Assert.Equal({"累计标的额: 35万元", "累计律师费: 7.3万元", "公司挽回损失: 0.44万元", "案件数: 5"}, {"Label1", "Label2", "Label3", "Label6"}.Select(Function(l) Forms("业绩统计").Controls(l).Text))
+        ' Years without cases, or without cases of a type, count as 0.
+        Assert.Equal(6, Tables("综合统计").Rows.Count)
+        Assert.Contains("系列 非诉(0)万 | 标签=0% | Y=0", Run("set 业绩统计 NumericComboBox1 " & (Date.Today.Year - 1), "click 业绩统计 统计", "get 业绩统计 Chart3"))
+        Run("set 业绩统计 NumericComboBox1 " & Date.Today.Year)
         Dim out = Run("click 业绩统计 统计", "click 业绩统计 统计", "get 业绩统计 Chart2", "get 业绩统计 Chart3", "click 业绩统计 Button5", "get 业绩统计 Chart4")
         Assert.Equal(4, Tables("业务统计").Rows.Count)
         Assert.Contains("系列 民事(2) | 标签=40% | Y=2" & Environment.NewLine & "系列 刑事(1) | 标签=20% | Y=1", out)
-        Assert.Contains("系列 行政诉讼(0.5)万 | 标签=10% | Y=0.5", out)
+        Assert.Contains("系列 行政诉讼(0.5)万 | 标签=6.85% | Y=0.5", out)
         Assert.Contains("[Bar] 案由分析" & Environment.NewLine & "系列  | 标签={#YVAL} | X=合同审查,合同纠纷,行政处罚,诈骗罪 | Y=1,2,1,1", out)
     End Sub
 
@@ -31,6 +35,8 @@ Public Class StatisticsTests
         Run("open 案件统计", "set 案件统计 ComboBox1 2025", "click 案件统计 分析1")
         Assert.Equal({"3件", "380000元", "46000元", "2760元", "43240元"}, {"Label7", "Label8", "Label9", "Label10", "Label11"}.Select(Function(l) Forms("案件统计").Controls(l).Text))
         Assert.StartsWith(Date.Today.Year & "|", Forms("案件统计").Controls("ComboBox1").ComboList)
+        Run("set 案件统计 ComboBox1 2024", "click 案件统计 分析1")
+        Assert.Equal({"0件", "0元"}, {"Label7", "Label8"}.Select(Function(l) Forms("案件统计").Controls(l).Text))
     End Sub
 
     <Fact>
@@ -56,8 +62,9 @@ Public Class StatisticsTests
              "insert into 工作记录(单位ID,开始时间,工作时长,收费金额,事务类型,业务类型) values ('GW1','2025-02-10 09:00:00',90,0,'咨询','合同')," &
              "('GW1','2025-02-20 14:00:00',120,500,'审查','合同'),('GW1','2025-05-06 10:00:00',60,0,'咨询','劳动'),('GW1','2025-11-03 09:00:00',150,1000,'出庭','诉讼')," &
              "('GW1','2024-06-01 09:00:00',300,2000,'出庭','诉讼'),('GW2','2025-03-01 09:00:00',240,0,'咨询','合同')")
-        Dim out = Run("select 顾问单位 0", "open 顾问报表", "set 顾问报表 DateTimePicker1 2025-01-01", "set 顾问报表 DateTimePicker2 2025-12-31", "click 顾问报表 统计",
+        Dim out = Run("select 顾问单位 0", "open 顾问报表", "set 顾问报表 DateTimePicker1 2025-01-01", "set 顾问报表 DateTimePicker2 2025-12-31", "click 顾问报表 统计", "click 顾问报表 统计",
                       "get 顾问报表 Chart1", "get 顾问报表 Chart2", "show 顾问报表_Table1")
+        Assert.Equal({3, 3}, {"Chart2", "Chart3"}.Select(Function(c) CType(Forms("顾问报表").Controls(c), WinForm.Chart).SeriesList.Count))
         Assert.Equal({"顾问律所:  甲公司", "工作时长:7小时", "总费用:51500元", "工时费:7357.1元/小时"}, {"Label1", "Label4", "Label5", "Label6"}.Select(Function(l) Forms("顾问报表").Controls(l).Text))
         Assert.Contains("X=1,2,3,4,5,6,7,8,9,10,11,12 | Y=0,3.5,0,0,1,0,0,0,0,0,2.5,0", out)
         Assert.Contains("系列 咨询(2.5小时) | 标签=35.71% | Y=150", out)
@@ -68,5 +75,7 @@ Public Class StatisticsTests
         Assert.Equal("", Forms("顾问报表").Controls("Label4").Text)
         Run("set 顾问报表 DateTimePicker1 2025-01-01", "set 顾问报表 DateTimePicker2 2025-12-31", "click 顾问报表 统计")
         Assert.Single(CType(Forms("顾问报表").Controls("Chart2"), WinForm.Chart).SeriesList)
+        Run("set 顾问报表 DateTimePicker1 2020-01-01", "set 顾问报表 DateTimePicker2 2020-12-31", "click 顾问报表 统计")
+        Assert.Equal("工作时长:0小时", Forms("顾问报表").Controls("Label4").Text)
     End Sub
 End Class

@@ -88,27 +88,29 @@ Public Module UserCode
             row = mydt.AddNew
             row("类型") = "民事"
             row("数量") = DT.Compute("count(案件类型)", "案件类型='民事'")
-            row("律师费") = Round2(DT.Compute("sum(代理费)", "案件类型='民事'") / 10000, 2)
+            row("律师费") = Round2(Val(DT.Compute("sum(代理费)", "案件类型='民事'").ToString) / 10000, 2)
 
             row = mydt.AddNew
             row("类型") = "刑事"
             row("数量") = DT.Compute("count(案件类型)", "案件类型='刑事'")
-            row("律师费") = Round2(DT.Compute("sum(代理费)", "案件类型='刑事'") / 10000, 2)
+            row("律师费") = Round2(Val(DT.Compute("sum(代理费)", "案件类型='刑事'").ToString) / 10000, 2)
 
             row = mydt.AddNew
             row("类型") = "行政诉讼"
             row("数量") = DT.Compute("count(案件类型)", "案件类型='行政诉讼'")
-            row("律师费") = Round2(DT.Compute("sum(代理费)", "案件类型='行政诉讼'") / 10000, 2)
+            row("律师费") = Round2(Val(DT.Compute("sum(代理费)", "案件类型='行政诉讼'").ToString) / 10000, 2)
 
             row = mydt.AddNew
             row("类型") = "非诉"
             row("数量") = DT.Compute("count(案件类型)", "案件类型='非诉'")
-            row("律师费") = Round2(DT.Compute("sum(代理费)", "案件类型='非诉'") / 10000, 2)
+            row("律师费") = Round2(Val(DT.Compute("sum(代理费)", "案件类型='非诉'").ToString) / 10000, 2)
         End If
         '案件总数
         Dim SumCount As Integer
+        Dim SumFee As Double
         With Tables("业务统计")
             SumCount = CInt(.Compute("Sum(数量)"))
+            SumFee = .Compute("Sum(律师费)")
             ChartX = e.Form.Controls("Chart2")
             ChartX.SeriesList.Clear()
             ChartX.VisualEffect = True
@@ -134,7 +136,7 @@ Public Module UserCode
             series.Length = 1
             series.Text = item("类型") & "(" & item("律师费") & ")万"
             series.Y(0) = item("律师费")
-            series.DataLabelText = Math.Round(item("律师费") * 100 / SumCount, 2) & "%"
+            series.DataLabelText = Math.Round(item("律师费") * 100 / SumFee, 2) & "%"
         Next
         ChartX.LegendVisible = True
         ChartX.LegendCompass = CompassEnum.East
@@ -596,7 +598,7 @@ Public Module UserCode
         Dim tablefindstr As String
         findtext = e.Form.Controls("TextBox1").text
         If findtext <> "" Then
-            tablefindstr = "单位名称 like '%" & findtext & "%'"
+            tablefindstr = "单位名称 like '%" & Replace(findtext, "'", "''") & "%'"
         End If
         Tables("顾问单位").Filter = tablefindstr
     End Sub
@@ -1026,19 +1028,19 @@ Public Module UserCode
 
 
     Public Sub TextBox1_TextChanged(ByVal e As Foxtable.ControlEventArgs)
-        Dim mywhere1 As String = e.Form.Controls("TextBox1").text
-        Dim mywhere2 As String = e.Form.Controls("ComboBox1").text
+        Dim mywhere1 As String = Replace(e.Form.Controls("TextBox1").text, "'", "''")
+        Dim mywhere2 As String = Replace(e.Form.Controls("ComboBox1").text, "'", "''")
         Dim mywherestr As String
 
         mywherestr = "delflag='false'"
 
         If mywhere1 <> "" Then
-            mywherestr = "[" & "主题" & "] like '%" & mywhere1 & "%' or [" & "关键词1" & "] Like '%" & mywhere1 & "%' " & "or [" & "关键词2" & "] like '%" & mywhere1 & "%' or [" & "关键词3" & "] like '%" & mywhere1 & "%'"
+            mywherestr = mywherestr & " and ([" & "主题" & "] like '%" & mywhere1 & "%' or [" & "关键词1" & "] Like '%" & mywhere1 & "%' " & "or [" & "关键词2" & "] like '%" & mywhere1 & "%' or [" & "关键词3" & "] like '%" & mywhere1 & "%')"
         End If
         If mywhere2 <> "" And mywhere1 <> "" Then
             mywherestr = mywherestr & " and [" & "类型" & "] = '" & mywhere2 & "'"
         ElseIf mywhere1 = "" And mywhere2 <> "" Then
-            mywherestr = "[" & "类型" & "] = '" & mywhere2 & "'"
+            mywherestr = mywherestr & " and [" & "类型" & "] = '" & mywhere2 & "'"
         End If
 
         Tables("案例法规库").Filter = mywherestr
@@ -1098,9 +1100,9 @@ Public Module UserCode
         cTable = Functions.Execute("GetOuterDataTable", "sqldb", SQL)
 
         If Not cTable Is Nothing Then
-            allbdes = Round2(cTable.Compute("sum(标的额)") / 10000, 2)
-            allldes = Round2(cTable.Compute("sum(代理费)") / 10000, 2)
-            allsun = Round2(cTable.Compute("sum(扣除税费)") / 10000, 2)
+            allbdes = Round2(Val(cTable.Compute("sum(标的额)").ToString) / 10000, 2)
+            allldes = Round2(Val(cTable.Compute("sum(代理费)").ToString) / 10000, 2)
+            allsun = Round2(Val(cTable.Compute("sum(扣除税费)").ToString) / 10000, 2)
             e.Form.Controls("Label1").text = "累计标的额: " & allbdes & "万元"
             e.Form.Controls("Label2").text = "累计律师费: " & allldes & "万元"
             e.Form.Controls("Label3").text = "公司挽回损失: " & allsun & "万元"
@@ -1127,9 +1129,9 @@ Public Module UserCode
             SQL = "select * from 案件信息 where Year(受理日期)=" & i
             cTable = Functions.Execute("GetOuterDataTable", "sqldb", SQL)
             If Not cTable Is Nothing Then
-                allbdes = Round2(cTable.Compute("sum(标的额)") / 10000, 2)
-                allldes = Round2(cTable.Compute("sum(代理费)") / 10000, 2)
-                allsun = Round2(cTable.Compute("sum(扣除税费)") / 10000, 2)
+                allbdes = Round2(Val(cTable.Compute("sum(标的额)").ToString) / 10000, 2)
+                allldes = Round2(Val(cTable.Compute("sum(代理费)").ToString) / 10000, 2)
+                allsun = Round2(Val(cTable.Compute("sum(扣除税费)").ToString) / 10000, 2)
                 myrow = ts2.AddNew(1)
                 myrow("年份") = i
                 myrow("标的额") = allbdes
@@ -1350,13 +1352,13 @@ Public Module UserCode
         i = Dtables.Compute("Count(案件名称)", "受理日期>=#" & Sday & "# and 受理日期<=#" & Eday & "#")
         e.Form.Controls("Label7").text = i & "件"
 
-        o = Dtables.Compute("Sum(标的额)", "受理日期>=#" & Sday & "# and 受理日期<=#" & Eday & "#")
+        o = Val(Dtables.Compute("Sum(标的额)", "受理日期>=#" & Sday & "# and 受理日期<=#" & Eday & "#").ToString)
         e.Form.Controls("Label8").text = o & "元"
 
-        ZongLde = Dtables.Compute("Sum(代理费)", "受理日期>=#" & Sday & "# and 受理日期<=#" & Eday & "#")
+        ZongLde = Val(Dtables.Compute("Sum(代理费)", "受理日期>=#" & Sday & "# and 受理日期<=#" & Eday & "#").ToString)
         e.Form.Controls("Label9").text = ZongLde & "元"
 
-        p = Dtables.Compute("Sum(扣除税费)", "受理日期>=#" & Sday & "# and 受理日期<=#" & Eday & "#")
+        p = Val(Dtables.Compute("Sum(扣除税费)", "受理日期>=#" & Sday & "# and 受理日期<=#" & Eday & "#").ToString)
         e.Form.Controls("Label10").text = p & "元"
 
         Kbdes = ZongLde - p
@@ -2116,13 +2118,13 @@ Public Module UserCode
 
         jies = jies.AddDays(1)
 
-        cishu = Tables("顾问单位.工作记录").Compute("Sum(工作时长)", "开始时间>='" & kais & "' and 开始时间<='" & jies & "'")
+        cishu = Val(Tables("顾问单位.工作记录").Compute("Sum(工作时长)", "开始时间>='" & kais & "' and 开始时间<='" & jies & "'").ToString)
         allhours = Round2(cishu / 60, 1)
         e.Form.Controls("Label4").text = "工作时长:" & allhours & "小时"
 
         monthhour = Tables("顾问单位").Current("顾问费")
 
-        hranking = Tables("顾问单位.工作记录").Compute("Sum(收费金额)", "开始时间>='" & kais & "' and 开始时间<='" & jies & "'")
+        hranking = Val(Tables("顾问单位.工作记录").Compute("Sum(收费金额)", "开始时间>='" & kais & "' and 开始时间<='" & jies & "'").ToString)
         e.Form.Controls("Label5").text = "总费用:" & monthhour + hranking & "元"
 
         '计算
@@ -2174,10 +2176,11 @@ Public Module UserCode
         Dim tabkllx As Table
         Dim hours2 As Integer
         tabkllx = Tables("统计表1")
-        hours2 = tabkllx.Compute("Sum(工作时长)")
+        hours2 = Val(tabkllx.Compute("Sum(工作时长)").ToString)
         Chart1 = e.Form.Controls("Chart2")
         Chart1.VisualEffect = True
         Chart1.ChartType = ChartTypeEnum.Pie
+        Chart1.SeriesList.Clear()
         For Each item As Row In tabkllx.Rows
             series = Chart1.SeriesList.Add
             series.Length = 1
@@ -2197,10 +2200,11 @@ Public Module UserCode
         Dim tabyewu As Table
         Dim hours3 As Integer
         tabyewu = Tables("统计表3")
-        hours3 = tabyewu.Compute("Sum(工作时长)")
+        hours3 = Val(tabyewu.Compute("Sum(工作时长)").ToString)
         Chart1 = e.Form.Controls("Chart3")
         Chart1.VisualEffect = True
         Chart1.ChartType = ChartTypeEnum.Pie
+        Chart1.SeriesList.Clear()
         For Each item As Row In tabyewu.Rows
             series = Chart1.SeriesList.Add
             series.Length = 1
