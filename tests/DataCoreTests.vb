@@ -1,9 +1,9 @@
-''' <summary>J1–J11: the project, its data and its table events, run through the host as a user types them.</summary>
+''' <summary>The project, its data and its table events, run through the host as a user types them.</summary>
 Public Class DataCoreTests
     Inherits HostTest
 
     <Fact>
-    Public Sub J1_OpenGivesTheSourcesTheirFilesAndLeavesThreeTablesUnloaded()
+    Public Sub OpenGivesTheSourcesTheirFilesAndLeavesThreeTablesUnloaded()
         Assert.Contains("数据源 lawfare: " & Path.Combine(Folder, "lawfare.mdb"), Opening)
         Assert.Contains("数据源 sqldb: " & Path.Combine(Folder, "lawfare.mdb"), Opening)
         Assert.Contains("数据源 update: " & Path.Combine(Folder, "update.mdb"), Opening)
@@ -18,14 +18,14 @@ Public Class DataCoreTests
     End Sub
 
     <Fact>
-    Public Sub J2_CloseDeletesEveryReminder()
+    Public Sub CloseDeletesEveryReminder()
         Seed("insert into 提醒(内容) values ('a'),('b')")
         Assert.Contains("项目已关闭", Run("exit"))
         Assert.Equal(0L, Scalar("select count(*) from 提醒"))
     End Sub
 
     <Fact>
-    Public Sub J3_SqlHelpersRunReadScalarAndReadTable()
+    Public Sub SqlHelpersRunReadScalarAndReadTable()
         Dim out = Run("call ExecuteSQL sqldb ""insert into {提醒}(内容) values ('x')""",
                       "call GetScalar sqldb ""select count(*) from {提醒}""",
                       "call GetOuterDataTable sqldb ""select 内容 from {提醒}""")
@@ -34,7 +34,7 @@ Public Class DataCoreTests
     End Sub
 
     <Fact>
-    Public Sub J4_NextCodeFollowsTheMonthsHighestCode()
+    Public Sub NextCodeFollowsTheMonthsHighestCode()
         Dim month = Format(Date.Today, "yyyyMM")
         Scalar("insert into 案件信息(系统编号,创建时间) values (@p0,@p1),(@p2,@p3)", "sqldb", "AJ" & month & "0007", Date.Now, "AJ" & Format(Date.Today.AddMonths(-1), "yyyyMM") & "0099", Date.Today.AddMonths(-1))
         Scalar("insert into 合同信息(系统编码,创建时间) values (@p0,@p1)", "sqldb", "HT" & month & "0012", Date.Now)
@@ -46,7 +46,7 @@ Public Class DataCoreTests
     End Sub
 
     <Fact>
-    Public Sub J5_CaseGridRefusesEditsAndFiltersItsLinkedTables()
+    Public Sub CaseGridRefusesEditsAndFiltersItsLinkedTables()
         Seed("insert into 案件信息(系统编号,案件名称) values ('A''1','甲')",
              "insert into 收支记录(案件编号) values ('A''1'),('B2')",
              "insert into 发票记录(案件编号) values ('A''1')")
@@ -62,7 +62,7 @@ Public Class DataCoreTests
     End Sub
 
     <Fact>
-    Public Sub J6_TickingOneProgressFlagClearsTheOther()
+    Public Sub TickingOneProgressFlagClearsTheOther()
         Seed("insert into 案件进展(案件进展,待办,完成) values ('立案',0,1)")
         Run("select 案件进展 0", "cell 案件进展 待办 True")
         Assert.Equal(False, Scalar("select 完成 from 案件进展"))
@@ -75,7 +75,7 @@ Public Class DataCoreTests
     End Sub
 
     <Fact>
-    Public Sub J7_SelectingLinkedCaseLawMovesTheLibrary()
+    Public Sub SelectingLinkedCaseLawMovesTheLibrary()
         Seed("insert into 案件信息(系统编号) values ('C1'),('C2')",
              "insert into 案例法规库(案件编号,主题) values ('X','一'),('C2','二'),('C1','三')")
         Run("open 案件信息", "select 案件信息 1")
@@ -84,7 +84,7 @@ Public Class DataCoreTests
     End Sub
 
     <Fact>
-    Public Sub J8_AttachmentsGoUnderTheCaseNameOrAreRefused()
+    Public Sub AttachmentsGoUnderTheCaseNameOrAreRefused()
         Dim file = Path.Combine(Folder, "a.txt"), second = Path.Combine(Folder, "b.txt")
         IO.File.WriteAllText(file, "x")
         IO.File.WriteAllText(second, "y")
@@ -100,7 +100,7 @@ Public Class DataCoreTests
     End Sub
 
     <Fact>
-    Public Sub J9_WorkflowStepsFollowTheCurrentTemplate()
+    Public Sub WorkflowStepsFollowTheCurrentTemplate()
         Seed("insert into 工作流程模板(模板名称) values ('一'),('二')",
              "insert into 模板明细(模板ID,流程节点) values (1,'立案'),(1,'开庭'),(2,'执行')")
         Run("open 流程模板", "select 工作流程模板 0", "click 流程模板 删除")
@@ -111,7 +111,7 @@ Public Class DataCoreTests
     End Sub
 
     <Fact>
-    Public Sub J10_IncomeGridRefusesEditsAndStylesTheDirection()
+    Public Sub IncomeGridRefusesEditsAndStylesTheDirection()
         Seed("insert into 收支记录(收支方向,经办人) values ('收入','甲'),('支出','乙')")
         Assert.Contains("不能编辑 经办人", Run("select 收支记录 0", "cell 收支记录 经办人 丁"))
         Dim out = Run("show 收支记录")
@@ -120,7 +120,7 @@ Public Class DataCoreTests
     End Sub
 
     <Fact>
-    Public Sub J11_DoubleClickOnAGroupShowsItsRights()
+    Public Sub DoubleClickOnAGroupShowsItsRights()
         Run("open 分组管理")
         Dim tree = CType(Forms("分组管理").Controls("TreeView1"), WinForm.TreeView)
         Assert.Contains("管理员默认拥有所有权限!", Run("select 分组管理_Table1 0", "dblclick 分组管理_Table1"))

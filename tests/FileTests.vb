@@ -1,7 +1,7 @@
 Imports NPOI.HSSF.UserModel
 Imports NPOI.SS.UserModel
 
-''' <summary>J48–J49: Excel export read back with NPOI, and backup and restore of lawfare.mdb.</summary>
+''' <summary>Excel export read back with NPOI, and backup and restore of lawfare.mdb.</summary>
 Public Class FileTests
     Inherits HostTest
 
@@ -16,7 +16,7 @@ Public Class FileTests
     End Function
 
     <Fact>
-    Public Sub J48_ExportsWriteWhatTheTableShowsAndTheWorkRecordDates()
+    Public Sub ExportsWriteWhatTheTableShowsAndTheWorkRecordDates()
         Seed("insert into 案件信息(系统编号,案件名称,标的额) values ('A1','甲',5),('B2','乙',12.5)",
              "insert into 顾问单位(单位编码,单位名称) values ('G1','丙')",
              "insert into 工作记录(单位ID,开始时间,结束时间,工作内容) values ('G1','2024-01-05','2024-01-06','审合同'),('G2','2024-02-01',NULL,'别家')")
@@ -40,7 +40,7 @@ Public Class FileTests
     End Sub
 
     <Fact>
-    Public Sub J49_RestoreBringsBackTheBackedUpRows()
+    Public Sub RestoreBringsBackTheBackedUpRows()
         Dim backup = Directory.CreateDirectory(Path.Combine(Folder, "备份")).FullName
         Dim out = Run("answer " & backup, "click 数据备份 Button6")
         Assert.Contains("[消息] 备份完成! -> OK", out)
@@ -54,7 +54,7 @@ Public Class FileTests
     End Sub
 
     <Fact>
-    Public Sub J48_J49_CancelledDialogsWriteAndRestoreNothing()
+    Public Sub CancelledDialogsWriteAndRestoreNothing()
         Dim out = Run("click 授权信息 导出", "click 数据备份 Button6", "answer no", "click 数据备份 还原", "answer yes", "click 数据备份 还原")
         Assert.Contains("[SaveFileDialog] Excel文件|*.xls -> Cancel", out)
         Assert.Contains("-> No", out)

@@ -1,4 +1,4 @@
-''' <summary>J12–J34: the ribbon and the forms, driven as a user clicks them.</summary>
+''' <summary>The ribbon and the forms, driven as a user clicks them.</summary>
 Public Class FormTests
     Inherits HostTest
 
@@ -7,7 +7,7 @@ Public Class FormTests
     End Function
 
     <Fact>
-    Public Sub J12_RibbonOpensFormsAndSetsTheMainTable()
+    Public Sub RibbonOpensFormsAndSetsTheMainTable()
         Run("ribbon 合同信息", "ribbon 案件统计")
         Assert.True(Forms("合同信息").Opened AndAlso Forms("案件统计").Opened)
         Assert.Same(Tables("合同信息"), MainTable)
@@ -23,7 +23,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J13_SavedLayoutIsKeptForTheNextOpen()
+    Public Sub SavedLayoutIsKeptForTheNextOpen()
         Run("ribbon 案件信息", "select 案件信息 0 案号", "click 案件信息 Button4", "ribbon 保存模板")
         Host.Close()
         Host.Open(Folder)
@@ -31,7 +31,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J14_CaseSearchLeavesDeletedCasesOut()
+    Public Sub CaseSearchLeavesDeletedCasesOut()
         Seed("insert into 案件信息(系统编号,案件名称,案号,受理日期,案由分类,扩展1,代理阶段,delflag) values ('A1','买卖纠纷','民初1','2025-03-01','合同纠纷','在办','一审',0),('A2','劳动争议','劳2','2026-05-01','劳动争议','结案','二审',0),('A3','删除纠纷','民初3','2026-01-01','合同纠纷','在办','一审',1)")
         Dim found = Function(control As String, value As String)
                         Run("set 案件信息 " & control & " " & value, "click 案件信息 查询", "set 案件信息 " & control & " """"")
@@ -55,7 +55,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J15_CaseProgressIsAddedSavedDeletedAndTakenFromATemplate()
+    Public Sub CaseProgressIsAddedSavedDeletedAndTakenFromATemplate()
         Seed("insert into 案件信息(系统编号) values ('A1')", "insert into 工作流程模板(模板名称) values ('诉讼'),('空')", "insert into 模板明细(模板ID,流程节点) values (1,'立案'),(1,'开庭')")
         Run("open 案件编辑", "click 案件编辑 案件进展新增")
         Assert.Contains("案件进展不允许为空!", Run("click 案件编辑 案件进展保存"))
@@ -73,7 +73,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J16_OpposingPartiesPreservationAndLinkedCaseLaw()
+    Public Sub OpposingPartiesPreservationAndLinkedCaseLaw()
         Seed("insert into 案件信息(系统编号) values ('A1')", "insert into 保全信息(案件编号,保全类型) values ('A1','冻结'),('A1','查封')", "insert into 案例法规库(案件编号,主题) values ('A1','一'),('A1','二')")
         Run("click 对方当事人编辑 Button6", "click 对方当事人编辑 Button6", "click 对方当事人编辑 删除")
         Assert.Equal("A1", Tables("案件信息.对方当事人").Rows.Single()("案件编号"))
@@ -93,7 +93,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J17_PickersFillTheCaseFromTreesAndTheCompanyList()
+    Public Sub PickersFillTheCaseFromTreesAndTheCompanyList()
         Seed("insert into 案件信息(系统编号,当事人) values ('A1','甲公司'),('A2','乙公司')")
         Run("select 案件信息 0", "open 案由下拉")
         Assert.Contains("下拉窗口关闭: 合同纠纷", Run("node 案由下拉 TreeView1 民事\合同纠纷 dblclick"))
@@ -113,7 +113,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J18_ConflictSearchFindsPartiesOnEitherSide()
+    Public Sub ConflictSearchFindsPartiesOnEitherSide()
         Seed("insert into 案件信息(案件名称,当事人,对方当事人) values ('一','甲公司','乙公司'),('二','丙公司','甲公司'),('三','丁','戊')")
         Run("click 案件信息 Button5", "set 冲突检索 TextBox1 甲", "click 冲突检索 查询")
         Assert.Equal({"一", "二"}, Tables("冲突检索_Table1").Rows.Select(Function(r) r("案件名称")))
@@ -122,7 +122,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J19_ContractsTemplatesAndTypes()
+    Public Sub ContractsTemplatesAndTypes()
         Seed("insert into 合同信息(合同名称) values ('采购合同'),('租赁合同')", "insert into 合同模板(模板名称,版本号) values ('采购模板','1'),('租赁模板','2')")
         Run("ribbon 合同信息", "set 合同信息 TextBox1 采购", "click 合同信息 Button7")
         Assert.Equal("采购合同", Tables("合同信息").Rows.Single()("合同名称"))
@@ -148,7 +148,7 @@ Public Class FormTests
         Assert.Equal("租赁合同", Tables("合同信息").Current("合同名称"))
     End Sub
     <Fact>
-    Public Sub J20_AdvisoryClientsContractsAndWorkRecords()
+    Public Sub AdvisoryClientsContractsAndWorkRecords()
         Seed("insert into 顾问单位(单位编码,单位名称,顾问费) values ('G1','甲律所',1000),('G2','乙事务所',0)",
              "insert into 工作记录(单位ID,开始时间,结束时间,事务类型) values ('G1','2026-03-01 09:00:00','2026-03-01 10:30:00','咨询'),('G1','2026-03-02 09:00:00',NULL,'谈判')")
         Run("ribbon 顾问单位", "set 顾问单位 TextBox1 甲", "click 顾问单位 查找")
@@ -171,7 +171,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J21_IncomeAndExpense()
+    Public Sub IncomeAndExpense()
         Dim year = Date.Today.Year
         Scalar("insert into 收支记录(发生日期,收支方向,收入金额) values (@p0,NULL,1),(@p1,NULL,2)", "sqldb", Date.Today, New Date(year - 1, 6, 1))
         Seed()
@@ -204,7 +204,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J22_Invoices()
+    Public Sub Invoices()
         Dim year = Date.Today.Year
         Scalar("insert into 发票记录(发票日期,发票号) values (@p0,'F1'),(@p1,'F0')", "sqldb", Date.Today, New Date(year - 1, 6, 1))
         Seed()
@@ -222,7 +222,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J23_Consultations()
+    Public Sub Consultations()
         Dim year = Date.Today.Year
         Scalar("insert into 咨询记录(咨询时间,当事人) values (@p0,'甲'),(@p1,'乙')", "sqldb", Date.Today, New Date(year - 1, 6, 1))
         Seed()
@@ -240,7 +240,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J24_LawyersAddSaveAndMoveBetweenUnsavedRows()
+    Public Sub LawyersAddSaveAndMoveBetweenUnsavedRows()
         Seed("insert into 律师信息(姓名) values ('甲'),('乙')")
         Run("ribbon 律师信息", "click 律师信息 新增")
         Assert.Equal(2, Tables("律师信息").Rows.Count)
@@ -269,7 +269,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J25_LawFirmIsSavedOnlyWithAName()
+    Public Sub LawFirmIsSavedOnlyWithAName()
         Run("ribbon 律所信息", "set 律所信息 TextBox1 """"")
         Assert.Contains("企业名称必须输入!", Run("click 律所信息 Button1"))
         Assert.True(Forms("律所信息").Opened)
@@ -279,7 +279,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J26_Trainings()
+    Public Sub Trainings()
         Seed("insert into 法律培训(培训名称,培训类型) values ('合同法','内训'),('劳动法','外训')")
         Run("ribbon 培训信息", "set 培训信息 TextBox1 合同", "click 培训信息 Button1")
         Assert.Equal("合同法", Tables("法律培训").Rows.Single()("培训名称"))
@@ -295,7 +295,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J27_CopyrightsPatentsTrademarksAndAuthorisations()
+    Public Sub CopyrightsPatentsTrademarksAndAuthorisations()
         Seed("insert into 版权信息(作品名称,作者,著作权人) values ('书','甲','乙'),('画','丙','丁')",
              "insert into 专利信息(专利名称,专利类型,发明人) values ('锁','发明','甲'),('门','外观','乙')",
              "insert into 商标信息(商标名称,商标分类) values ('红','9'),('蓝','35')",
@@ -322,7 +322,7 @@ Public Class FormTests
         Next
     End Sub
     <Fact>
-    Public Sub J28_CaseLawLibraryTreeSearchAndCategories()
+    Public Sub CaseLawLibraryTreeSearchAndCategories()
         Seed("insert into 案例法规库(主题,类型,分类,关键词1,delflag) values ('买卖','案例','民法典','合同',0),('设立','法规','公司法','股东',0),('租赁','法规','民法典','房屋',0),('旧','案例','刑法','合同',1)")
         Run("ribbon 案例法规")
         Assert.Equal("显示所有行", CType(Forms("案例法规").Controls("TreeView1"), WinForm.TreeView).Nodes(0).Text)
@@ -348,7 +348,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J29_OrganisationAndReferenceLists()
+    Public Sub OrganisationAndReferenceLists()
         For Each c In {"公司层级|公司层级|新增|保存|Button1|公司层级", "公司机构|公司机构|Button6|保存|Button10|公司名称", "部门信息|部门|Button1|Button2|Button4|",
                        "业务类型|业务类型|添加|保存|删除|业务名称", "事务类型|事务类型|-|BtnSave|删除|类型名称", "受理机关|受理机关|Button5|Button4|Button3|名称"}
             Dim w = c.Split("|"c)
@@ -365,7 +365,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J30_WorkflowTemplatesAndTheirSteps()
+    Public Sub WorkflowTemplatesAndTheirSteps()
         Run("ribbon 流程模板", "click 流程模板 新增", "cell 工作流程模板 模板名称 诉讼")
         Assert.True(Forms("模板编辑").Opened)
         Run("click 模板编辑 明细新增", "cell 工作流程模板.模板明细 流程节点 立案", "click 模板编辑 明细新增", "cell 工作流程模板.模板明细 流程节点 作废", "click 模板编辑 明细删除", "click 模板编辑 保存")
@@ -378,7 +378,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J31_ListFormsLoadTheirRowsWhenOpened()
+    Public Sub ListFormsLoadTheirRowsWhenOpened()
         Scalar("insert into 案件进展(案件进展,完成) values ('甲',0),('乙',1)")
         Scalar("insert into 保全信息(保全类型) values ('冻结'),('扣押'),('扣押'),('查封')")
         For Each c In {"未完成阶段|1", "未完成工作|1", "冻结信息|1", "扣押信息|2", "查封信息|1"}
@@ -390,7 +390,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J32_MainWindowOpensRemindersAndReadClearsThem()
+    Public Sub MainWindowOpensRemindersAndReadClearsThem()
         Seed("insert into 提醒(内容) values ('开庭'),('交费')")
         Run("open 主界面")
         Assert.True(Forms("提醒").Opened)
@@ -399,7 +399,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J33_ColumnsMoveAndTheirWidthsAreWritten()
+    Public Sub ColumnsMoveAndTheirWidthsAreWritten()
         Run("ribbon 案件信息", "select 案件信息 0 案件名称", "click 案件信息 RightImg")
         Assert.Equal(2, Tables("案件信息").Cols("案件名称").Index)
         Run("click 案件信息 Button4", "click 案件信息 Button4")
@@ -409,7 +409,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub J34_ButtonsOpenAndCloseTheirForms()
+    Public Sub ButtonsOpenAndCloseTheirForms()
         For Each c In {"登录 设置服务器 服务器设置", "关于 Button5 软件注册", "登录 Button7 找回密码", "用户管理 Button6 分组管理", "用户管理 Button5 增加用户"}
             Dim w = c.Split(" "c)
             Run("click " & w(0) & " " & w(1))

@@ -1,4 +1,4 @@
-''' <summary>J51–J60: the global code (008), run through the host's `run` command.</summary>
+''' <summary>The global code (008), run through the host's `run` command.</summary>
 Public Class GlobalCodeTests
     Inherits HostTest
 
@@ -10,52 +10,52 @@ Public Class GlobalCodeTests
     End Function
 
     <Fact>
-    Public Sub J51_GetPYGivesThePinyinAndTheInitials()
+    Public Sub GetPYGivesThePinyinAndTheInitials()
         ' Initials compare by collation, which on Mono is by code point: 中 is before 吖, 国 before 妸 (README).
         Assert.Equal("ZHONG GUOa|中Da", Results("run GetPY 中国a", "run GetPY 中国a True"))
     End Sub
 
     <Fact>
-    Public Sub J52_FractFindsTheNearestFraction()
+    Public Sub FractFindsTheNearestFraction()
         Assert.Equal("3/4|22/7", Results("run Fract 0.75", "run Fract 3.14159 0.01"))
     End Sub
 
     <Fact>
-    Public Sub J53_IdCardGivesBirthdaySexAndChecksum()
+    Public Sub IdCardGivesBirthdaySexAndChecksum()
         Assert.Equal("True|False|False|女|1949-12-31|男|1949-12-31", Results("run ValidPIN 11010519491231002X", "run ValidPIN 110105194912310021", "run ValidPIN 1101051949123100AX",
             "run ReadSex 11010519491231002X", "run ReadBirthDay 11010519491231002X", "run ReadSex 110105491231001", "run ReadBirthDay 110105491231001"))
     End Sub
 
     <Fact>
-    Public Sub J54_ChineseDates()
+    Public Sub ChineseDates()
         Assert.Equal("贰零贰肆年叁月拾伍日|二○二四年十二月二十日|贰零贰肆年零叁月壹拾伍日", Results("run CUDate 2024-03-15", "run CLDate 2024-12-20", "run CCDate 2024-03-15"))
     End Sub
 
     <Fact>
-    Public Sub J55_ChineseNumeralsAndMoney()
+    Public Sub ChineseNumeralsAndMoney()
         Assert.Equal("4|￥|5|0|零叁|壹拾贰元叁角整|壹佰元零伍分|壹万零伍|壹点零贰|柒|叁零伍|三零五",
             Results("run GetDigit 1234.5 0", "run GetDigit 1234.5 4", "run GetDigit 1234.5 -1", "run GetDigit 1234.5 -2", "run CCNumber 3", "run CUMoney 12.3",
                     "run CUMoney 100.05", "run CUNumber 10005", "run CUNumber 1.02", "run CUDigit 7", "run CUNUM 305", "run CLNUM 305"))
     End Sub
 
     <Fact>
-    Public Sub J56_EnglishNumbersAndMoney()
+    Public Sub EnglishNumbersAndMoney()
         Assert.Equal("One Thousand Two Hundred And Thirty Four|One Thousand Two Hundred And Thirty Four Dollars And Fifty Six Cents|One Dollar And One Cent",
             Results("run EUNumber 1234", "run EUMoney 1234.56", "run EUMoney 1.01"))
     End Sub
 
     <Fact>
-    Public Sub J57_StringConversions()
+    Public Sub StringConversions()
         Assert.Equal("ａｂ１|ab1|国语|國語|Hello World", Results("run StrToWide ab1", "run StrToNarrow ａｂ１", "run StrToSimplified 國語", "run StrToTraditional 国语", "run StrToTitleCase ""hello world"""))
     End Sub
 
     <Fact>
-    Public Sub J58_Bases()
+    Public Sub Bases()
         Assert.Equal("1010|FF|10|255|15|10", Results("run DecToBin 10", "run DecToHex 255", "run DecToOct 8", "run HexToDec FF", "run OctToDec 17", "run BinToDec 1010"))
     End Sub
 
     <Fact>
-    Public Sub J59_DateYMDCountsYearsMonthsAndDays()
+    Public Sub DateYMDCountsYearsMonthsAndDays()
         Assert.Equal("y = 1|m = 1|d = 1|y = 0|m = 9|d = 23", Results("run DateYMD 2021-03-01 2020-01-31", "run DateYMD 2020-05-10 2021-03-05"))
     End Sub
 
@@ -94,7 +94,7 @@ Public Class GlobalCodeTests
     End Sub
 
     <Fact>
-    Public Sub J60_UpdateFromAFolderHttpAndFtpRestartsThroughExtractFiles()
+    Public Sub UpdateFromAFolderHttpAndFtpRestartsThroughExtractFiles()
         Assert.Equal("False", Results("run Update"))
         Dim srv = Path.Combine(Folder, "srv"), got = Path.Combine(Folder, "got")
         Directory.CreateDirectory(srv)

@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
 
-''' <summary>J50: the two schema upgrades of 004, run on a lawfare.mdb made older by hand.</summary>
+''' <summary>The two schema upgrades of 004, run on a lawfare.mdb made older by hand.</summary>
 Public Class SchemaTests
     Inherits HostTest
 
@@ -22,7 +22,7 @@ Public Class SchemaTests
     End Function
 
     <Fact>
-    Public Sub J50_UpdatetableAddsTheMissingColumnsAndTables()
+    Public Sub UpdatetableAddsTheMissingColumnsAndTables()
         OpenOlder("update")
         Scalar("update {update} set updateflag='1' where type='add'", "update")
         Assert.DoesNotContain("书记员", Columns("案件信息"))
@@ -42,7 +42,7 @@ Public Class SchemaTests
     End Sub
 
     <Fact>
-    Public Sub J50_SecondUpgradeAddsTheWorkflowTablesToLawfare()
+    Public Sub SecondUpgradeAddsTheWorkflowTablesToLawfare()
         ' The 'add' row first: updatetable reads the 'update' row, whichever comes first.
         Scalar("update {update} set type=case type when 'add' then 'update' else 'add' end", "update")
         OpenOlder("add")
@@ -54,7 +54,7 @@ Public Class SchemaTests
     End Sub
 
     <Fact>
-    Public Sub J50_FlagAtZeroChangesNothing()
+    Public Sub FlagAtZeroChangesNothing()
         OpenOlder("none")
         Dim out = Run("call updatetable", "call updatetable2")
         Assert.DoesNotContain("更新完成", out)

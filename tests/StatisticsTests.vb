@@ -1,4 +1,4 @@
-''' <summary>J35–J38: the statistics forms on cases, income and expense and work records of two years, against figures worked out by hand.</summary>
+''' <summary>The statistics forms on cases, income and expense and work records of two years, against figures worked out by hand.</summary>
 Public Class StatisticsTests
     Inherits HostTest
 
@@ -14,7 +14,7 @@ Public Class StatisticsTests
     End Sub
 
     <Fact>
-    Public Sub J35_BusinessStatisticsLabelsAndCharts()
+    Public Sub BusinessStatisticsLabelsAndCharts()
         Cases(Date.Today.Year)
         Run("open 业绩统计")
         Assert.Equal({"累计标的额: 35万元", "累计律师费: 7.3万元", "公司挽回损失: 0.44万元", "案件数: 5"}, {"Label1", "Label2", "Label3", "Label6"}.Select(Function(l) Forms("业绩统计").Controls(l).Text))
@@ -30,7 +30,7 @@ Public Class StatisticsTests
     End Sub
 
     <Fact>
-    Public Sub J36_CaseStatisticsOfTheChosenYear()
+    Public Sub CaseStatisticsOfTheChosenYear()
         Cases(2026)
         Run("open 案件统计", "set 案件统计 ComboBox1 2025", "click 案件统计 分析1")
         Assert.Equal({"3件", "380000元", "46000元", "2760元", "43240元"}, {"Label7", "Label8", "Label9", "Label10", "Label11"}.Select(Function(l) Forms("案件统计").Controls(l).Text))
@@ -40,7 +40,7 @@ Public Class StatisticsTests
     End Sub
 
     <Fact>
-    Public Sub J37_CrossTabsByYearAndMonthWithinTheDates()
+    Public Sub CrossTabsByYearAndMonthWithinTheDates()
         Cases(2026)
         Seed("insert into 收支记录(发生日期,收支类型,收入金额,支出金额) values ('2026-03-05','代理费',10000,NULL),('2026-03-20','代理费',20000,NULL)," &
              "('2026-03-25','诉讼费',NULL,2500),('2026-07-10','代理费',30000,NULL),('2026-07-12','差旅费',NULL,800),('2025-05-08','代理费',25000,NULL)," &
@@ -57,7 +57,7 @@ Public Class StatisticsTests
     End Sub
 
     <Fact>
-    Public Sub J38_AdvisoryReportOfOneClientWithinTheDates()
+    Public Sub AdvisoryReportOfOneClientWithinTheDates()
         Seed("insert into 顾问单位(单位编码,单位名称,顾问费) values ('GW1','甲公司',50000),('GW2','乙公司',30000)",
              "insert into 工作记录(单位ID,开始时间,工作时长,收费金额,事务类型,业务类型) values ('GW1','2025-02-10 09:00:00',90,0,'咨询','合同')," &
              "('GW1','2025-02-20 14:00:00',120,500,'审查','合同'),('GW1','2025-05-06 10:00:00',60,0,'咨询','劳动'),('GW1','2025-11-03 09:00:00',150,1000,'出庭','诉讼')," &

@@ -1,4 +1,4 @@
-''' <summary>J39–J47: users, groups, rights, registration, password, login, server settings and web links.</summary>
+''' <summary>Users, groups, rights, registration, password, login, server settings and web links.</summary>
 Public Class UserTests
     Inherits HostTest
 
@@ -18,7 +18,7 @@ Public Class UserTests
     End Function
 
     <Fact>
-    Public Sub J39_UsersAreAddedChangedAndDeleted()
+    Public Sub UsersAreAddedChangedAndDeleted()
         Assert.Equal("打开窗口 用户管理|[消息] 请选择用户! -> OK|打开窗口 增加用户|[消息] 请输入用户名和用户分组! -> OK|[消息] 增加用户失败,存在同名用户! -> OK|关闭窗口 增加用户",
             Results("open 用户管理", "click 用户管理 Button7", "open 增加用户", "click 增加用户 Button2", "set 增加用户 UserName admin",
                     "set 增加用户 UserGroup 普通用户", "click 增加用户 Button2", "set 增加用户 UserName 张三", "set 增加用户 PassWord 123", "click 增加用户 Button2"))
@@ -33,7 +33,7 @@ Public Class UserTests
     End Sub
 
     <Fact>
-    Public Sub J40_DataRightsOfAUserAreTickedAndKept()
+    Public Sub DataRightsOfAUserAreTickedAndKept()
         Scalar("insert into Users (Name, [Group]) values ('张三', '普通用户')")
         Assert.Contains("[消息] 请选择用户! -> OK", Run("open 用户管理", "click 用户管理 Button10"))
         Assert.Equal("打开窗口 数据权限|当前用户:  张三|[消息] 保存成功! -> OK",
@@ -45,7 +45,7 @@ Public Class UserTests
     End Sub
 
     <Fact>
-    Public Sub J41_GroupsGetRightsAndOnlyAnEmptyGroupIsDeleted()
+    Public Sub GroupsGetRightsAndOnlyAnEmptyGroupIsDeleted()
         Scalar("insert into Users (Name, [Group]) values ('张三', '普通用户')")
         Assert.Equal("打开窗口 分组管理|[消息] 分组名不允许为空! -> OK", Results("open 分组管理", "click 分组管理 新增", "click 分组管理 Button1"))
         Run("cell 分组管理_Table1 gname 律师组")
@@ -59,7 +59,7 @@ Public Class UserTests
     End Sub
 
     <Fact>
-    Public Sub J42_OnlineRegistrationAndTheServerHalvesGoToTheRegistrationServer()
+    Public Sub OnlineRegistrationAndTheServerHalvesGoToTheRegistrationServer()
         Dim register = {"open 在线注册", "set 在线注册 TextBox1 张三", "set 在线注册 TextBox4 13800000000", "set 在线注册 TextBox2 zhangsan.example.com",
                         "set 在线注册 TextBox3 示例律师事务所", "click 在线注册 Button9", "set 在线注册 TextBox2 zhangsan@example.com", "click 在线注册 Button9"}
         Assert.Equal("打开窗口 在线注册|[消息] 邮箱地址格式不正确! -> OK|[消息] 注册服务器无法连通!请检查网络,或稍后再试! -> OK", Results(register))
@@ -72,7 +72,7 @@ Public Class UserTests
     End Sub
 
     <Fact>
-    Public Sub J43_AWrongRegistrationCodeIsRefusedAndCheckregAnswersZero()
+    Public Sub AWrongRegistrationCodeIsRefusedAndCheckregAnswersZero()
         ' Codes that the password screens make: the machine code and "<date><user name>" enciphered.
         Run("open 修改密码", "set 修改密码 TextBox2 " & ComputerId, "set 修改密码 TextBox3 " & ComputerId, "click 修改密码 Button4", "open 用户管理",
             "open 增加用户", "set 增加用户 UserName 张三", "set 增加用户 UserGroup 普通用户", "set 增加用户 PassWord 2030-01-01admin", "click 增加用户 Button2")
@@ -88,7 +88,7 @@ Public Class UserTests
     End Sub
 
     <Fact>
-    Public Sub J44_PasswordIsShownAndChanged()
+    Public Sub PasswordIsShownAndChanged()
         Assert.Equal("打开窗口 找回密码|admin|打开窗口 修改密码|[消息] 原密码错误,请重新输入! -> OK|[消息] 两次输入的密码不一样,请重新输入! -> OK|[消息] 修改密码成功! -> OK|关闭窗口 修改密码",
             Results("open 找回密码", "get 找回密码 TextBox1", "open 修改密码", "set 修改密码 TextBox1 错的", "click 修改密码 Button4", "set 修改密码 TextBox1 """"",
                     "set 修改密码 TextBox2 abc", "set 修改密码 TextBox3 abd", "click 修改密码 Button4", "set 修改密码 TextBox3 abc", "click 修改密码 Button4"))
@@ -97,7 +97,7 @@ Public Class UserTests
     End Sub
 
     <Fact>
-    Public Sub J45_LoginShowsTheUserTheFirmAndTheUsbDisk()
+    Public Sub LoginShowsTheUserTheFirmAndTheUsbDisk()
         File.WriteAllText(Path.Combine(Folder, "config.txt"), "user" & vbTab & "张三")
         Assert.Equal("打开窗口 登录|张三|版本日期:" & PublishDate & "|示例律师事务所|未检测到U盘!",
             Results("open 登录", "get 登录 UserName", "get 登录 Label4", "get 登录 Label5", "get 登录 TextBox3"))
@@ -109,7 +109,7 @@ Public Class UserTests
     End Sub
 
     <Fact>
-    Public Sub J46_ServerSettingsAreKeptInTheProjectFolder()
+    Public Sub ServerSettingsAreKeptInTheProjectFolder()
         Assert.Equal("打开窗口 服务器设置|[消息] 保存成功! -> OK|关闭窗口 服务器设置",
             Results("open 服务器设置", "set 服务器设置 TextBox1 127.0.0.1", "set 服务器设置 TextBox2 8080", "click 服务器设置 Button10"))
         Host.Close()
@@ -118,7 +118,7 @@ Public Class UserTests
     End Sub
 
     <Fact>
-    Public Sub J47_WebLinksPrintTheirAddresses()
+    Public Sub WebLinksPrintTheirAddresses()
         Assert.Equal("打开 https://www.fatianshi.cn/legaloffice?source=<partner-id>|打开 https://partner.fatianshi.cn?source=<partner-id>|打开 https://zhuanlan.zhihu.com/p/519134613",
             Results("click 主界面 Button1", "click 主界面 在线听课", "click 主界面 网络教程"))
     End Sub
