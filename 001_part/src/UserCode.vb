@@ -35,7 +35,6 @@ Public Module UserCode
                 table5.Filter = "案件编号 = '" & Replace(drt.Current("系统编号") & "", "'", "''") & "'"
 
             End If
-            drt = Nothing
         End If
 
     End Sub
@@ -50,10 +49,10 @@ Public Module UserCode
         Dim dr As DataRow = e.DataRow
         ' A null case name cancels the attach, since the name becomes the subfolder.
         If dr.IsNull("案件名称") Then
-            Dim rsult = MessageBox.Show("请先输入案件名称,系统会按照案件建立文件夹!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show("请先输入案件名称,系统会按照案件建立文件夹!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
             e.Cancel = True
         Else
-            e.SubFolder = (dr("案件名称"))
+            e.SubFolder = dr("案件名称")
         End If
 
     End Sub

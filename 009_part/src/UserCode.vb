@@ -18,7 +18,6 @@ Public Module UserCode
                 ' Value is unquoted, e.g. _Identify 5 gives "模板ID = 5".
                 nTable.Filter = "模板ID = " & wTable.Current("_Identify")
             End If
-            wTable = Nothing
         End If
 
 
