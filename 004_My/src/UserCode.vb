@@ -17,10 +17,10 @@ Public Module UserCode
 	Public Function AAyhBUwq4WQS0E333(ByVal Args() As Object) As Object
 
 		'EXE数据库更新代码
-		Dim command3 As New SQLCommand
-		command3.ConnectionName = "update"
-		command3.CommandText = "select updateflag from {update} where type='update'"
-		Dim updateflag As String = command3.ExecuteScalar()
+		Dim sqlCmd As New SQLCommand
+		sqlCmd.ConnectionName = "update"
+		sqlCmd.CommandText = "select updateflag from {update} where type='update'"
+		Dim updateflag As String = sqlCmd.ExecuteScalar()
 
 		If updateflag = "1" Then
 
@@ -67,8 +67,6 @@ Public Module UserCode
 			End If
 
 
-			tt = Nothing
-
 
 			'添加案件进展字段
 			Dim tt1 As ADOXTable
@@ -78,7 +76,6 @@ Public Module UserCode
 				tt1.AddColumn("待办", ADOXType.YesNo, 16)
 				tt1.AddColumn("完成", ADOXType.YesNo, 16)
 			End If
-			tt1 = Nothing
 
 			Dim tablenames As List(Of String)
 			tablenames = OO_00oOO.Connections("lawfare").GetTableNames
@@ -105,8 +102,8 @@ Public Module UserCode
 				End With
 				dbt.AddTable(ta, True, True)
 
-				Dim tables As ADOXTable = dbt.NewTable("对方当事人")
-				With tables
+				Dim parties As ADOXTable = dbt.NewTable("对方当事人")
+				With parties
 					.AddColumn("公司名称", ADOXType.Text, 30)
 					.AddColumn("法人名称", ADOXType.Text, 20)
 					.AddColumn("个人名称", ADOXType.Text, 20)
@@ -115,7 +112,7 @@ Public Module UserCode
 					.AddColumn("联系电话", ADOXType.Text, 20)
 					.AddColumn("案件编号", ADOXType.Text, 20)
 				End With
-				dbt.AddTable(tables, True, True)
+				dbt.AddTable(parties, True, True)
 
 
 			End If
@@ -126,8 +123,8 @@ Public Module UserCode
 
 			' The flag is reset only after every schema change has succeeded. An exception before
 			' this point leaves it at "1", so the upgrade runs again on the next start.
-			command3.CommandText = "update {update} set updateflag='0' where type='update'"
-			command3.ExecuteNonQuery()
+			sqlCmd.CommandText = "update {update} set updateflag='0' where type='update'"
+			sqlCmd.ExecuteNonQuery()
 			MessageBox.Show("更新完成,请重启软件!")
 			' Exits so that the changed tables are loaded fresh when the program is restarted.
 			Syscmd.Project.Exit()
@@ -140,12 +137,12 @@ Public Module UserCode
 
 
 		'EXE数据库更新代码
-		Dim command3 As New SQLCommand
-		command3.ConnectionName = "update"
+		Dim sqlCmd As New SQLCommand
+		sqlCmd.ConnectionName = "update"
 		' This upgrade keys off the row with type='add', so it is flagged and reset independently
 		' of the one above.
-		command3.CommandText = "select updateflag from {update} where type='add'"
-		Dim updateflag As String = command3.ExecuteScalar()
+		sqlCmd.CommandText = "select updateflag from {update} where type='add'"
+		Dim updateflag As String = sqlCmd.ExecuteScalar()
 
 		If updateflag = "1" Then
 
@@ -168,15 +165,15 @@ Public Module UserCode
 				End With
 				dbt.AddTable(table, True, True)
 
-				Dim tables As ADOXTable = dbt.NewTable("模板明细")
-				With tables
+				Dim steps As ADOXTable = dbt.NewTable("模板明细")
+				With steps
 					.AddColumn("模板ID", ADOXType.Master, 16)
 
 					.AddColumn("流程节点", ADOXType.Text, 30)
 					.AddColumn("顺序", ADOXType.Text, 16)
 
 				End With
-				dbt.AddTable(tables, True, True)
+				dbt.AddTable(steps, True, True)
 
 
 			End If
@@ -185,8 +182,8 @@ Public Module UserCode
 			dbt.Close()
 
 
-			command3.CommandText = "update {update} set updateflag='0' where type='add'"
-			command3.ExecuteNonQuery()
+			sqlCmd.CommandText = "update {update} set updateflag='0' where type='add'"
+			sqlCmd.ExecuteNonQuery()
 			Syscmd.Project.Exit()
 		End If
 
@@ -197,19 +194,19 @@ Public Module UserCode
 
 		' Args(0) selects the series: "AJ" for cases, "GW" for advisory clients, "HT" for
 		' contracts. Any other value returns Nothing.
-		Dim Type As String = CType(Args(0), String)
-		Dim Sqlcon As New SQLCommand
-		Sqlcon.ConnectionName = "sqldb"
+		Dim Type As String = Args(0)
+		Dim sqlCmd As New SQLCommand
+		sqlCmd.ConnectionName = "sqldb"
 
 		If Type = "AJ" Then
-			Dim prefix1 As String = "AJ" & Format(Date.Today, "yyyyMM")
+			Dim prefix As String = "AJ" & Format(Date.Today, "yyyyMM")
 
 			' Only rows created in the current month are searched, so the sequence restarts at
 			' 0001 each month.
-			Sqlcon.CommandText = "Select Max(系统编号) as 单据编号 From {案件信息} where Year(创建时间) =" & _
+			sqlCmd.CommandText = "Select Max(系统编号) as 单据编号 From {案件信息} where Year(创建时间) =" & _
 			Date.Today.Year & " and Month(创建时间)=" & Date.Today.Month
 
-			Dim table As Foxtable.DataTable = Sqlcon.ExecuteReader(False)
+			Dim table As Foxtable.DataTable = sqlCmd.ExecuteReader(False)
 			If table IsNot Nothing Then
 				For Each dr As Foxtable.DataRow In table.DataRows
 					Dim no As String = dr("单据编号")
@@ -221,25 +218,25 @@ Public Module UserCode
 						Dim num As Integer
 						If Integer.TryParse(no, num) Then
 							num += 1
-							A01PjlWzm08LLpznR = prefix1 & Format(num, "0000")
+							A01PjlWzm08LLpznR = prefix & Format(num, "0000")
 						End If
 					Else
-						A01PjlWzm08LLpznR = prefix1 & "0001"
+						A01PjlWzm08LLpznR = prefix & "0001"
 					End If
 				Next
 			Else
-				A01PjlWzm08LLpznR = prefix1 & "0001"
+				A01PjlWzm08LLpznR = prefix & "0001"
 			End If
 		End If
 
 
 		If Type = "GW" Then
-			Dim prefix1 As String = "GW" & Format(Date.Today, "yyyyMM")
+			Dim prefix As String = "GW" & Format(Date.Today, "yyyyMM")
 
-			Sqlcon.CommandText = "Select Max(单位编码) as 单位编码 From {顾问单位} where Year(创建时间) =" & _
+			sqlCmd.CommandText = "Select Max(单位编码) as 单位编码 From {顾问单位} where Year(创建时间) =" & _
 			Date.Today.Year & " and Month(创建时间)=" & Date.Today.Month
 
-			Dim table As Foxtable.DataTable = Sqlcon.ExecuteReader(False)
+			Dim table As Foxtable.DataTable = sqlCmd.ExecuteReader(False)
 			If table IsNot Nothing Then
 				For Each dr As Foxtable.DataRow In table.DataRows
 					Dim no As String = dr("单位编码")
@@ -248,25 +245,25 @@ Public Module UserCode
 						Dim num As Integer
 						If Integer.TryParse(no, num) Then
 							num += 1
-							A01PjlWzm08LLpznR = prefix1 & Format(num, "0000")
+							A01PjlWzm08LLpznR = prefix & Format(num, "0000")
 						End If
 					Else
-						A01PjlWzm08LLpznR = prefix1 & "0001"
+						A01PjlWzm08LLpznR = prefix & "0001"
 					End If
 				Next
 			Else
-				A01PjlWzm08LLpznR = prefix1 & "0001"
+				A01PjlWzm08LLpznR = prefix & "0001"
 			End If
 		End If
 
 
 		If Type = "HT" Then
-			Dim prefix1 As String = "HT" & Format(Date.Today, "yyyyMM")
+			Dim prefix As String = "HT" & Format(Date.Today, "yyyyMM")
 
-			Sqlcon.CommandText = "Select Max(系统编码) as 系统编码 From {合同信息} where Year(创建时间) =" & _
+			sqlCmd.CommandText = "Select Max(系统编码) as 系统编码 From {合同信息} where Year(创建时间) =" & _
 			Date.Today.Year & " and Month(创建时间)=" & Date.Today.Month
 
-			Dim table As Foxtable.DataTable = Sqlcon.ExecuteReader(False)
+			Dim table As Foxtable.DataTable = sqlCmd.ExecuteReader(False)
 			If table IsNot Nothing Then
 				For Each dr As Foxtable.DataRow In table.DataRows
 					Dim no As String = dr("系统编码")
@@ -275,14 +272,14 @@ Public Module UserCode
 						Dim num As Integer
 						If Integer.TryParse(no, num) Then
 							num += 1
-							A01PjlWzm08LLpznR = prefix1 & Format(num, "0000")
+							A01PjlWzm08LLpznR = prefix & Format(num, "0000")
 						End If
 					Else
-						A01PjlWzm08LLpznR = prefix1 & "0001"
+						A01PjlWzm08LLpznR = prefix & "0001"
 					End If
 				Next
 			Else
-				A01PjlWzm08LLpznR = prefix1 & "0001"
+				A01PjlWzm08LLpznR = prefix & "0001"
 			End If
 		End If
 
@@ -295,13 +292,11 @@ Public Module UserCode
 	Public Function ANDoDVSJYdXMynswv(ByVal Args() As Object) As Object
 
 		Dim sPath As String = CStr(Args(0))
-		Dim arr As New List(Of Object)
 		Dim Pn, Fs, Df, Ld, Pd As Object
 
 		Fs = GetObject("winmgmts:\\.\root\cimv2")
 		Pn = Fs.execquery("Select * From Win32_DiskDrive where InterfaceType='USB'")
 		For Each Df In Pn
-			arr.Add(Df.PNPDeviceID)
 			Dim Pt = Fs.execquery("Associators of {Win32_DiskDrive.DeviceID='" & Df.DeviceId & _
 				"'} where AssocClass = Win32_DiskDriveToDiskPartition")
 			For Each Ld In Pt
@@ -315,8 +310,7 @@ Public Module UserCode
 						' first "&". For example, "...\ABC123&0" gives "ABC123".
 						Dim res() As String = Split(Df.PNPDeviceID, "\")
 						res = Split(res(UBound(res)), "&")
-						Dim id As String = res(0)
-						Return id
+						Return res(0)
 					End If
 				Next
 			Next
@@ -373,40 +367,34 @@ Public Module UserCode
 	''' </summary>
 	Public Function ABVhvIPKq1m4MScR8(ByVal Args() As Object) As Object
 
-		Dim ConnectionName1 As Object = Args(0)
-		Dim CommandText1 As Object = Args(1)
-		Dim Sqlcon As New SQLCommand
-		Sqlcon.ConnectionName = ConnectionName1
-		Sqlcon.CommandText = CommandText1
-		Return Sqlcon.ExecuteNonQuery
+		Dim sqlCmd As New SQLCommand
+		sqlCmd.ConnectionName = Args(0)
+		sqlCmd.CommandText = Args(1)
+		Return sqlCmd.ExecuteNonQuery
 
 	End Function
 
 	Public Function AXQapSPASs5grhpRm(ByVal Args() As Object) As Object
 
-		Dim ConnectionName1 As Object = Args(0)
-		Dim CommandText1 As Object = Args(1)
-		Dim Sqlcon As New SQLCommand
-		Sqlcon.ConnectionName = ConnectionName1
-		Sqlcon.CommandText = CommandText1
-		Return Sqlcon.ExecuteScalar
+		Dim sqlCmd As New SQLCommand
+		sqlCmd.ConnectionName = Args(0)
+		sqlCmd.CommandText = Args(1)
+		Return sqlCmd.ExecuteScalar
 
 	End Function
 
 	Public Function AKPw40BaQj1naO7CU(ByVal Args() As Object) As Object
 
 
-		Dim ConnectionName1 As Object = Args(0)
-		Dim CommandText1 As Object = Args(1)
 		Dim fromDB As Boolean = False
 		' The optional third argument is passed to ExecuteReader and defaults to False.
 		If Args.Length = 3 Then
 			fromDB = Args(2)
 		End If
-		Dim Sqlcon As New SQLCommand
-		Sqlcon.ConnectionName = ConnectionName1
-		Sqlcon.CommandText = CommandText1
-		Return Sqlcon.ExecuteReader(fromDB)
+		Dim sqlCmd As New SQLCommand
+		sqlCmd.ConnectionName = Args(0)
+		sqlCmd.CommandText = Args(1)
+		Return sqlCmd.ExecuteReader(fromDB)
 
 	End Function
 
