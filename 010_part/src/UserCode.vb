@@ -37,16 +37,12 @@ Public Module UserCode
     End Sub
 
     Public Sub 合同模板_关闭_Click(ByVal e As Foxtable.ControlEventArgs)
-        Dim table As Row
-        table = Tables("合同模板").Current
-        table.Reject()
+        Tables("合同模板").Current.Reject()
         e.Form.Close()
     End Sub
 
     Public Sub Button4_Click_11(ByVal e As Foxtable.ControlEventArgs)
-        Dim row As Row
-        row = Tables("案件信息.保全信息").Current
-        row.Reject()
+        Tables("案件信息.保全信息").Current.Reject()
         e.Form.Close()
     End Sub
 
@@ -171,8 +167,7 @@ Public Module UserCode
         mvSQLCmd.ConnectionName = "sqldb1"
 
         mvSQLCmd.CommandText = "insert into regcomp(compname,reguser) values('" & Replace(e.Form.Controls("TextBox1").text & "", "'", "''") & "','" & Replace(Tables("用户").Rows(0)("用户名") & "", "'", "''") & "')"
-        If (mvSQLCmd.ExecuteNonQuery() = 1) Then
-        End If
+        mvSQLCmd.ExecuteNonQuery()
         e.Form.Close()
     End Sub
 
@@ -252,8 +247,7 @@ Public Module UserCode
             mvSQLCmd.ConnectionName = "sqldb1"
 
             mvSQLCmd.CommandText = "insert into lawyerinfo(lsname,lsmail,lsdh,lsdw,reguser) values('" & Replace(Table.Current("姓名") & "", "'", "''") & "','" & Replace(Table.Current("邮箱") & "", "'", "''") & "','" & Replace(Table.Current("电话1") & "", "'", "''") & "','" & Replace(Table.Current("所属律所") & "", "'", "''") & "','" & Replace(Tables("用户").Rows(0)("用户名") & "", "'", "''") & "')"
-            If (mvSQLCmd.ExecuteNonQuery() = 1) Then
-            End If
+            mvSQLCmd.ExecuteNonQuery()
         End If
     End Sub
 
@@ -482,9 +476,7 @@ Public Module UserCode
 
     Public Sub 阶段信息_取消_Click(ByVal e As Foxtable.ControlEventArgs)
         If Tables("案件信息.案例法规库").Current("主题") = "" Then
-            Dim table As Row
-            table = Tables("案件信息.案例法规库").Current
-            table.Reject()
+            Tables("案件信息.案例法规库").Current.Reject()
         End If
 
         e.Form.Close()
@@ -517,17 +509,15 @@ Public Module UserCode
     End Sub
 
     Public Sub 工作流程模板明细_删除_Click(ByVal e As Foxtable.ControlEventArgs)
-        Dim mytab As Row
-        mytab = Tables("工作流程模板.模板明细").Current
-        If Not mytab Is Nothing Then
-            mytab.Delete()
+        Dim row As Row
+        row = Tables("工作流程模板.模板明细").Current
+        If Not row Is Nothing Then
+            row.Delete()
         End If
     End Sub
 
     Public Sub 合同信息_取消_Click(ByVal e As Foxtable.ControlEventArgs)
-        Dim Table As Row
-        Table = Tables("合同信息").Current
-        Table.Reject()
+        Tables("合同信息").Current.Reject()
         e.Form.Close()
     End Sub
 
@@ -673,9 +663,7 @@ Public Module UserCode
     End Sub
 
     Public Sub 专利信息_取消_Click(ByVal e As Foxtable.ControlEventArgs)
-        Dim table As Row
-        table = Tables("专利信息").Current
-        table.Reject()
+        Tables("专利信息").Current.Reject()
         e.Form.Close()
 
     End Sub
@@ -747,21 +735,11 @@ Public Module UserCode
     End Sub
 
     Public Sub 顾问律所_取消_Click(ByVal e As Foxtable.ControlEventArgs)
-        Dim row As Row
-
-        row = Tables("顾问单位").Current
-        row.Reject()
+        Tables("顾问单位").Current.Reject()
         e.Form.Close()
     End Sub
 
     Public Sub TreeView1_AfterCheck(ByVal e As Foxtable.TreeViewEventArgs)
-        Dim treeview1 As WinForm.TreeView
-        Dim myNode As WinForm.TreeNode
-
-
-        treeview1 = e.Form.Controls("TreeView1")
-        myNode = treeview1.SelectedNode
-
         If Not e.Node.ParentNode Is Nothing Then
             e.Node.ParentNode.Checked = False
         End If
@@ -778,7 +756,6 @@ Public Module UserCode
             Dim table As Table
             Dim book As New Foxtable.XLS.Book
             Dim Sheet As Foxtable.XLS.Sheet = book.Sheets(0)
-            Dim style As Foxtable.XLS.Style = book.NewStyle
 
             table = Tables("顾问报表_Table1")
 
@@ -948,10 +925,10 @@ Public Module UserCode
     End Sub
 
     Public Sub 工作流程模板m_删除_Click(ByVal e As Foxtable.ControlEventArgs)
-        Dim mytab As Row
-        mytab = Tables("工作流程模板").Current
-        If Not mytab Is Nothing Then
-            mytab.Delete()
+        Dim row As Row
+        row = Tables("工作流程模板").Current
+        If Not row Is Nothing Then
+            row.Delete()
         End If
     End Sub
 
@@ -995,32 +972,32 @@ Public Module UserCode
 
     Public Sub Button8_Click(ByVal e As Foxtable.TreeViewEventArgs)
         If e.Node.Level = 1 Then
-            Dim table As Row
+            Dim current As Row
             Dim row As DataRow
-            table = Tables("案件信息").Current
+            current = Tables("案件信息").Current
             row = e.Node.DataRow
-            table("案由分类") = row("二级")
-            e.Form.DropDownBox.Value = table("案由分类")
+            current("案由分类") = row("二级")
+            e.Form.DropDownBox.Value = current("案由分类")
             '激活收缩..
             e.Form.DropDownBox.CloseDropdown()
         End If
         If e.Node.Level = 2 Then
-            Dim table As Row
+            Dim current As Row
             Dim row As DataRow
-            table = Tables("案件信息").Current
+            current = Tables("案件信息").Current
             row = e.Node.DataRow
-            table("案由分类") = row("三级")
-            e.Form.DropDownBox.Value = table("案由分类")
+            current("案由分类") = row("三级")
+            e.Form.DropDownBox.Value = current("案由分类")
             '激活收缩..
             e.Form.DropDownBox.CloseDropdown()
         End If
         If e.Node.Level = 3 Then
-            Dim table As Row
+            Dim current As Row
             Dim row As DataRow
-            table = Tables("案件信息").Current
+            current = Tables("案件信息").Current
             row = e.Node.DataRow
-            table("案由分类") = row("四级")
-            e.Form.DropDownBox.Value = table("案由分类")
+            current("案由分类") = row("四级")
+            e.Form.DropDownBox.Value = current("案由分类")
             '激活收缩..
             e.Form.DropDownBox.CloseDropdown()
         End If
@@ -1095,8 +1072,8 @@ Public Module UserCode
 
         e.Form.Controls("NumericComboBox1").value = Date.Today.Year
         e.Form.Controls("NumericComboBox2").value = Date.Today.Year
-        Dim nowimte As Integer = Date.Today.Year
-        Dim SQL As String = "select * from 案件信息 where Year(受理日期)=" & nowimte
+        Dim thisyear As Integer = Date.Today.Year
+        Dim SQL As String = "select * from 案件信息 where Year(受理日期)=" & thisyear
         cTable = Functions.Execute("GetOuterDataTable", "sqldb", SQL)
 
         If Not cTable Is Nothing Then
@@ -1120,12 +1097,12 @@ Public Module UserCode
         Dim ts2 = DataTables("综合统计")
 
         myrow = ts2.AddNew(1)
-        myrow("年份") = nowimte
+        myrow("年份") = thisyear
         myrow("标的额") = allbdes
         myrow("律师费") = allldes
         myrow("挽回损失") = allsun
 
-        For i As Integer = nowimte - 1 To nowimte - 5 Step -1
+        For i As Integer = thisyear - 1 To thisyear - 5 Step -1
             SQL = "select * from 案件信息 where Year(受理日期)=" & i
             cTable = Functions.Execute("GetOuterDataTable", "sqldb", SQL)
             If Not cTable Is Nothing Then
@@ -1161,13 +1138,6 @@ Public Module UserCode
     End Sub
 
     Public Sub treeview1test_Load(ByVal e As Foxtable.TreeViewEventArgs)
-        Dim treeview1 As WinForm.TreeView
-        Dim myNode As WinForm.TreeNode
-
-
-        treeview1 = e.Form.Controls("TreeView1")
-        myNode = treeview1.SelectedNode
-
         If Not e.Node.ParentNode Is Nothing Then
             e.Node.ParentNode.Checked = False
         End If
@@ -1337,31 +1307,31 @@ Public Module UserCode
         Dim ZongLde As Double
         Dim Sday As Date
         Dim Eday As Date
-        Dim AjType As String
+        Dim 年份 As String
         Dim Kbdes As Double
         Dim i As Integer
-        Dim o, p As Double
+        Dim 标的额, 扣除税费 As Double
 
         Dtables = DataTables("案件信息")
 
         '计算时间段
-        AjType = e.Form.Controls("ComboBox1").text
-        Sday = New Date(AjType, 1, 1)
-        Eday = New Date(AjType, 12, 31)
+        年份 = e.Form.Controls("ComboBox1").text
+        Sday = New Date(年份, 1, 1)
+        Eday = New Date(年份, 12, 31)
 
         i = Dtables.Compute("Count(案件名称)", "受理日期>=#" & Sday & "# and 受理日期<=#" & Eday & "#")
         e.Form.Controls("Label7").text = i & "件"
 
-        o = Val(Dtables.Compute("Sum(标的额)", "受理日期>=#" & Sday & "# and 受理日期<=#" & Eday & "#").ToString)
-        e.Form.Controls("Label8").text = o & "元"
+        标的额 = Val(Dtables.Compute("Sum(标的额)", "受理日期>=#" & Sday & "# and 受理日期<=#" & Eday & "#").ToString)
+        e.Form.Controls("Label8").text = 标的额 & "元"
 
         ZongLde = Val(Dtables.Compute("Sum(代理费)", "受理日期>=#" & Sday & "# and 受理日期<=#" & Eday & "#").ToString)
         e.Form.Controls("Label9").text = ZongLde & "元"
 
-        p = Val(Dtables.Compute("Sum(扣除税费)", "受理日期>=#" & Sday & "# and 受理日期<=#" & Eday & "#").ToString)
-        e.Form.Controls("Label10").text = p & "元"
+        扣除税费 = Val(Dtables.Compute("Sum(扣除税费)", "受理日期>=#" & Sday & "# and 受理日期<=#" & Eday & "#").ToString)
+        e.Form.Controls("Label10").text = 扣除税费 & "元"
 
-        Kbdes = ZongLde - p
+        Kbdes = ZongLde - 扣除税费
         e.Form.Controls("Label11").text = Kbdes & "元"
 
     End Sub
@@ -1396,9 +1366,7 @@ Public Module UserCode
     End Sub
 
     Public Sub Button3_Click_2(ByVal e As Foxtable.ControlEventArgs)
-        Dim table As Row
-        table = Tables("商标信息").Current
-        table.Reject()
+        Tables("商标信息").Current.Reject()
         e.Form.Close()
 
     End Sub
@@ -1426,7 +1394,7 @@ Public Module UserCode
     End Sub
 
     Public Sub 使用工作流程_Click(ByVal e As Foxtable.ControlEventArgs)
-        Dim tablename As DataTable
+        Dim mytab As DataTable
         Dim sqlCmd As SQLCommand
         Dim tmpid As Integer
         Dim rw As DataRow
@@ -1441,9 +1409,9 @@ Public Module UserCode
 
         sqlCmd.CommandText = "select * from {模板明细} where 模板ID=" & tmpid & " order by [_Identify]"
 
-        tablename = sqlCmd.ExecuteReader()
-        If tablename.DataRows.Count > 0 Then
-            For Each rw In tablename.DataRows
+        mytab = sqlCmd.ExecuteReader()
+        If mytab.DataRows.Count > 0 Then
+            For Each rw In mytab.DataRows
                 Tables("案件信息.案件进展").AddNew()
                 Tables("案件信息.案件进展").Current("案件进展") = rw("流程节点")
             Next
@@ -1623,9 +1591,7 @@ Public Module UserCode
     End Sub
 
     Public Sub Button2_Click_4(ByVal e As Foxtable.ControlEventArgs)
-        Dim row As Row
-        row = Tables("案例法规库").Current
-        row.Reject()
+        Tables("案例法规库").Current.Reject()
         e.Form.Close()
     End Sub
 
@@ -1683,17 +1649,13 @@ Public Module UserCode
     End Sub
 
     Public Sub Button3_Click_4(ByVal e As Foxtable.ControlEventArgs)
-        Dim table As Row
-        table = Tables("发票记录").Current
-        table.Reject()
+        Tables("发票记录").Current.Reject()
         e.Form.Close()
     End Sub
 
 
     Public Sub Button11_Click(ByVal e As Foxtable.ControlEventArgs)
-        Dim table As Row
-        table = Tables("法律培训").Current
-        table.Reject()
+        Tables("法律培训").Current.Reject()
         e.Form.Close()
     End Sub
 
@@ -1755,9 +1717,7 @@ Public Module UserCode
     End Sub
 
     Public Sub 授权信息_取消_Click(ByVal e As Foxtable.ControlEventArgs)
-        Dim table As Row
-        table = Tables("授权信息").Current
-        table.Reject()
+        Tables("授权信息").Current.Reject()
         e.Form.Close()
     End Sub
 
@@ -1817,11 +1777,9 @@ Public Module UserCode
     End Sub
 
     Public Sub Button3_Click_5(ByVal e As Foxtable.FormEventArgs)
-        Dim tmptype As String
         Dim rw As Row
         rw = Tables("用户").Rows(0)
-        tmptype = rw("用户名")
-        e.Form.Controls("TextBox1").Text = tmptype
+        e.Form.Controls("TextBox1").Text = rw("用户名")
 
     End Sub
 
@@ -1886,7 +1844,6 @@ Public Module UserCode
             Dim table As Table
             Dim book As New Foxtable.XLS.Book
             Dim Sheet As Foxtable.XLS.Sheet = book.Sheets(0)
-            Dim style As Foxtable.XLS.Style = book.NewStyle
 
             table = Tables("顾问报表_Table2")
 
@@ -2018,12 +1975,12 @@ Public Module UserCode
 
     Public Sub Button7_Click_7(ByVal e As Foxtable.TreeViewEventArgs)
         If e.Node.Level = 1 Then
-            Dim table As Row
+            Dim current As Row
             Dim row As DataRow
-            table = Tables("案例法规库").Current
+            current = Tables("案例法规库").Current
             row = e.Node.DataRow
-            table("分类") = row("名称")
-            e.Form.DropDownBox.Value = table("分类")
+            current("分类") = row("名称")
+            e.Form.DropDownBox.Value = current("分类")
             '激活收缩..
             e.Form.DropDownBox.CloseDropdown()
         End If
@@ -2112,24 +2069,24 @@ Public Module UserCode
         Dim jies As DateTime = e.Form.Controls("DateTimePicker2").value
         Dim allhours As Double
         Dim series As WinForm.ChartSeries
-        Dim monthhour As Double
-        Dim hranking As Double
-        Dim cishu As Integer
+        Dim 顾问费 As Double
+        Dim 收费金额 As Double
+        Dim 工作时长 As Integer
 
         jies = jies.AddDays(1)
 
-        cishu = Val(Tables("顾问单位.工作记录").Compute("Sum(工作时长)", "开始时间>='" & kais & "' and 开始时间<='" & jies & "'").ToString)
-        allhours = Round2(cishu / 60, 1)
+        工作时长 = Val(Tables("顾问单位.工作记录").Compute("Sum(工作时长)", "开始时间>='" & kais & "' and 开始时间<='" & jies & "'").ToString)
+        allhours = Round2(工作时长 / 60, 1)
         e.Form.Controls("Label4").text = "工作时长:" & allhours & "小时"
 
-        monthhour = Tables("顾问单位").Current("顾问费")
+        顾问费 = Tables("顾问单位").Current("顾问费")
 
-        hranking = Val(Tables("顾问单位.工作记录").Compute("Sum(收费金额)", "开始时间>='" & kais & "' and 开始时间<='" & jies & "'").ToString)
-        e.Form.Controls("Label5").text = "总费用:" & monthhour + hranking & "元"
+        收费金额 = Val(Tables("顾问单位.工作记录").Compute("Sum(收费金额)", "开始时间>='" & kais & "' and 开始时间<='" & jies & "'").ToString)
+        e.Form.Controls("Label5").text = "总费用:" & 顾问费 + 收费金额 & "元"
 
         '计算
         Dim unithour As Double
-        unithour = Round2((monthhour + hranking) / allhours, 1)
+        unithour = Round2((顾问费 + 收费金额) / allhours, 1)
         e.Form.Controls("Label6").text = "工时费:" & unithour & "元/小时"
 
         '构建辅助表
@@ -2313,9 +2270,7 @@ Public Module UserCode
     End Sub
 
     Public Sub 工作记录_取消_Click(ByVal e As Foxtable.ControlEventArgs)
-        Dim Table As Row
-        Table = Tables("顾问单位.工作记录").Current
-        Table.Reject()
+        Tables("顾问单位.工作记录").Current.Reject()
         e.Form.Close()
 
     End Sub
@@ -2452,10 +2407,7 @@ Public Module UserCode
     End Sub
 
     Public Sub 版权_取消_Click(ByVal e As Foxtable.ControlEventArgs)
-        Dim table As Row
-
-        table = Tables("版权信息").Current
-        table.Reject()
+        Tables("版权信息").Current.Reject()
         e.Form.Close()
     End Sub
 
@@ -2661,19 +2613,19 @@ Public Module UserCode
 
     Public Sub 顾问工作_保存_Click(ByVal e As Foxtable.ControlEventArgs)
 
-        Dim neirong, cishishan, yewu As String
-        cishishan = e.Form.Controls("ComboBox3").text
-        yewu = e.Form.Controls("ComboBox1").text
-        neirong = e.Form.Controls("TextBox3").text
-        If cishishan = "" Then
+        Dim 工作内容, 主办律师, 事务类型 As String
+        主办律师 = e.Form.Controls("ComboBox3").text
+        事务类型 = e.Form.Controls("ComboBox1").text
+        工作内容 = e.Form.Controls("TextBox3").text
+        If 主办律师 = "" Then
             MessageBox.Show("请选择【主办律师】!")
             Exit Sub
         End If
-        If yewu = "" Then
+        If 事务类型 = "" Then
             MessageBox.Show("请选择【事务类型】!")
             Exit Sub
         End If
-        If neirong = "" Then
+        If 工作内容 = "" Then
             MessageBox.Show("请输入【工作内容】!")
             Exit Sub
         End If
@@ -2712,9 +2664,7 @@ Public Module UserCode
     End Sub
 
     Public Sub Button3_Click_8(ByVal e As Foxtable.ControlEventArgs)
-        Dim Table As Row
-        Table = Tables("收支记录").Current
-        Table.Reject()
+        Tables("收支记录").Current.Reject()
         e.Form.Close()
     End Sub
 
@@ -2739,9 +2689,7 @@ Public Module UserCode
     End Sub
 
     Public Sub 咨询记录_取消_Click(ByVal e As Foxtable.ControlEventArgs)
-        Dim Table As Row
-        Table = Tables("咨询记录").Current
-        Table.Reject()
+        Tables("咨询记录").Current.Reject()
         e.Form.Close()
     End Sub
 
@@ -2826,51 +2774,51 @@ Public Module UserCode
     End Sub
 
     Public Sub 保存_律所信息_Click(ByVal e As Foxtable.ControlEventArgs)
-        Dim name1, name2 As String
-        Dim name4 As String
-        Dim name5 As String
-        Dim name6 As String
-        Dim 监督检查机关部门 As String
-        Dim 登记范围 As String
+        Dim 年份, mywherestr As String
+        Dim 案由分类 As String
+        Dim 案件状态 As String
+        Dim 代理阶段 As String
+        Dim 案件名称 As String
+        Dim 案号 As String
 
 
-        监督检查机关部门 = e.Form.Controls("TextBox11").text
-        登记范围 = e.Form.Controls("TextBox14").text
-        name1 = e.Form.Controls("ComboBox1").text
-        name4 = e.Form.Controls("DropBox1").text
+        案件名称 = e.Form.Controls("TextBox11").text
+        案号 = e.Form.Controls("TextBox14").text
+        年份 = e.Form.Controls("ComboBox1").text
+        案由分类 = e.Form.Controls("DropBox1").text
 
-        name5 = e.Form.Controls("ComboBox2").text
-        name6 = e.Form.Controls("ComboBox3").text  '代理阶段
+        案件状态 = e.Form.Controls("ComboBox2").text
+        代理阶段 = e.Form.Controls("ComboBox3").text
 
-        name2 = "And delflag=0 " '逻辑删除
-        If 监督检查机关部门 <> "" Then
-            name2 = name2 & "and [" & "案件名称" & "] Like '%" & Replace(监督检查机关部门, "'", "''") & "%' "
+        mywherestr = "And delflag=0 " '逻辑删除
+        If 案件名称 <> "" Then
+            mywherestr = mywherestr & "and [" & "案件名称" & "] Like '%" & Replace(案件名称, "'", "''") & "%' "
         End If
 
-        If 登记范围 <> "" Then
-            name2 = name2 & "and [" & "案号" & "] Like '%" & Replace(登记范围, "'", "''") & "%' "
+        If 案号 <> "" Then
+            mywherestr = mywherestr & "and [" & "案号" & "] Like '%" & Replace(案号, "'", "''") & "%' "
         End If
 
-        If name1 <> "" Then
+        If 年份 <> "" Then
             Dim dtBegin, dtEnd As Date
-            dtBegin = New Date(name1, 1, 1)
-            dtEnd = New Date(name1, 12, 31)
-            name2 = name2 & "and 受理日期 >= #" & dtBegin & "# And 受理日期 <= #" & dtEnd & "# "
+            dtBegin = New Date(年份, 1, 1)
+            dtEnd = New Date(年份, 12, 31)
+            mywherestr = mywherestr & "and 受理日期 >= #" & dtBegin & "# And 受理日期 <= #" & dtEnd & "# "
         End If
 
-        If name4 <> "" Then
-            name2 = name2 & "and [" & "案由分类" & "] Like '%" & Replace(name4, "'", "''") & "%' "
+        If 案由分类 <> "" Then
+            mywherestr = mywherestr & "and [" & "案由分类" & "] Like '%" & Replace(案由分类, "'", "''") & "%' "
         End If
 
-        If name5 <> "" Then
-            name2 = name2 & "and [" & "扩展1" & "] Like '%" & Replace(name5, "'", "''") & "%' "
+        If 案件状态 <> "" Then
+            mywherestr = mywherestr & "and [" & "扩展1" & "] Like '%" & Replace(案件状态, "'", "''") & "%' "
         End If
-        If name6 <> "" Then
-            name2 = name2 & "and [" & "代理阶段" & "] Like '%" & Replace(name6, "'", "''") & "%' "
+        If 代理阶段 <> "" Then
+            mywherestr = mywherestr & "and [" & "代理阶段" & "] Like '%" & Replace(代理阶段, "'", "''") & "%' "
         End If
 
-        If name2 <> "" Then
-            DataTables("案件信息").LoadFilter = name2.Substring(3, name2.Length - 3)
+        If mywherestr <> "" Then
+            DataTables("案件信息").LoadFilter = mywherestr.Substring(3, mywherestr.Length - 3)
             DataTables("案件信息").Load()
         Else
             DataTables("案件信息").LoadFilter = ""
